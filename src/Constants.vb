@@ -1,0 +1,23 @@
+Module Constants
+
+    ''' <summary>
+    ''' Ends with a dot so a resource name can be appended directly.
+    ''' </summary>
+    Friend Const ArcEngineRootNamespace As String = "Galrono.Compass.Map.ArcEngine."
+    Friend Const ControlName As String = "ArcEngine"
+
+    ''' <summary>
+    ''' These tag strings must match the literals in AxControlMapMethods, which passes
+    ''' SpatialReferenceGraphics and SpatialReferenceGraphicsDigitised directly.
+    ''' </summary>
+    Friend Const SpatialRefGraphics As String = "SpatialReferenceGraphics"
+    Friend Const SpatialRefGraphicsDigitised As String = "SpatialReferenceGraphicsDigitised"
+    Friend Const SpatialRefGraphicsSelected As String = "SpatialReferenceGraphicsSelected"
+
+    Friend Const SpatialRefGraphicsBounds As String = "SpatialReferenceGraphicsBounds"
+
+    ' ESRI Tags for operations, 
+    ' Concerns the visibility of the instances of the named control.
+    Friend Const FileDrop As String = "FileDrop"
+    Friend Const ESRINames As String = "ESRI Names"
+End Module
