@@ -8,7 +8,7 @@ Imports ESRI.ArcGIS.Carto
 ''' names.
 ''' </summary>
 Public Class ArcEngine
-    Inherits Arccommon.Tools.MapTool
+    Inherits Tools.Zoom
 
 #Region "Constructor"
 

@@ -26,8 +26,8 @@ Module ArcMapUnitConversions
     ''' This is the inverse of ArcMapUnit2GalronoUnit for the eight listed units. Any other value
     ''' returns the default esriSRUnitType.
     ''' </summary>
-    Friend Function GalronoUnit2ArcMapUnit(ByVal unit As Global.Galrono.Compass.BusinessLayer.Spatial.Unit.UnitTypes) As ESRI.ArcGIS.Geometry.esriSRUnitType
-        Select Case unit
+    Friend Function GalronoUnit2ArcMapUnit(ByVal unitType As Global.Galrono.Compass.BusinessLayer.Spatial.Unit.UnitTypes) As ESRI.ArcGIS.Geometry.esriSRUnitType
+        Select Case unitType
             Case Unit.UnitTypes.DecimalDegrees : Return esriSRUnitType.esriSRUnit_Degree
             Case Unit.UnitTypes.Feet : Return esriSRUnitType.esriSRUnit_Foot
             Case Unit.UnitTypes.Kilometers : Return esriSRUnitType.esriSRUnit_Kilometer

@@ -20,4 +20,9 @@ Module Constants
     ' Concerns the visibility of the instances of the named control.
     Friend Const FileDrop As String = "FileDrop"
     Friend Const ESRINames As String = "ESRI Names"
+
+    ' Names of the layers that carry the application's site information.
+    Friend Const SiteInformationInfo As String = "SiteInformation"
+    Friend Const FieldsLayerInfo As String = "FieldsLayer"
+    Friend Const ProtectedAreasOverlayInfo As String = "ProtectedAreasOverlay"
 End Module

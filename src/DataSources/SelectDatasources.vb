@@ -7,6 +7,7 @@ Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Geodatabase
 Imports System.IO
 Imports Galrono.Compass.BusinessLayer.DataSources.FileSystem
+Imports Galrono.Compass.BusinessLayer.DataSources.FileSystem.Esri
 Imports Galrono.Compass.Map.ArcCommon
 Imports ESRI.ArcGIS.DataSourcesFile
 
@@ -35,13 +36,13 @@ Public Class SelectDatasources
         If WorkspaceFactory.IsFileDatabaseWorkspaceFactory(directory) Then
             datasources = SelectGeodatabase(directory)
         ElseIf WorkspaceFactory.IsVPFWorkspaceFactory(directory) Then
-            Dim dataset As Esri.EsriVPF = Nothing
+            Dim dataset As EsriVPF = Nothing
             _eds = directoryHelper.GetDirectoryDatasets(directory, _factory.VPFFactory)
             dsn = _eds.Next
             Do Until dsn Is Nothing
                 ' The VPF entry takes the workspace path as it is, without appending the dataset
                 ' name.
-                dataset = New Esri.EsriVPF(dsn.Name, dsn.WorkspaceName.PathName)
+                dataset = New EsriVPF(dsn.Name, dsn.WorkspaceName.PathName)
                 datasources.Add(dataset)
                 dsn = _eds.Next
             Loop
@@ -51,7 +52,7 @@ Public Class SelectDatasources
             Do Until dsn Is Nothing
                 ' The TIN path is the workspace path plus the name. For example, C:\tins and name
                 ' surf give C:\tins\surf.
-                Dim tin As New Esri.EsriTin(dsn.Name, dsn.WorkspaceName.PathName & "\" & dsn.Name)
+                Dim tin As New EsriTin(dsn.Name, dsn.WorkspaceName.PathName & "\" & dsn.Name)
                 datasources.Add(tin)
                 dsn = _eds.Next
             Loop
@@ -59,16 +60,16 @@ Public Class SelectDatasources
             _eds = directoryHelper.GetDirectoryDatasets(directory, _factory.RasterWorkspaceFactory)
             dsn = _eds.Next
             Do Until dsn Is Nothing
-                Dim raster As Esri.EsriDirectoryRasterDataset = Nothing
+                Dim raster As EsriDirectoryRasterDataset = Nothing
                 ' EndsWith here is case-sensitive, so a name ending in ".TOC" takes the other
                 ' branch. RPF table-of-contents files keep the scanned folder itself as their
                 ' directory.
                 If dsn.Name.EndsWith(".toc") Then
-                    raster = New Esri.EsriDirectoryRasterDataset(dsn.Name, directory, Esri.EsriDirectoryRasterDataset.EsriRasterFormatType.RPF)
+                    raster = New EsriDirectoryRasterDataset(dsn.Name, directory, EsriDirectoryRasterDataset.EsriRasterFormatType.RPF)
                 Else
                     ' Any other raster name is treated as a subfolder of the scanned folder. For
                     ' example, C:\data with name elev gives C:\data\elev.
-                    raster = New Esri.EsriDirectoryRasterDataset(dsn.Name, New DirectoryInfo(directory.FullName & "\" & dsn.Name), Esri.EsriDirectoryRasterDataset.EsriRasterFormatType.Raster)
+                    raster = New EsriDirectoryRasterDataset(dsn.Name, New DirectoryInfo(directory.FullName & "\" & dsn.Name), EsriDirectoryRasterDataset.EsriRasterFormatType.Raster)
                 End If
 
                 If Not raster Is Nothing Then
@@ -77,12 +78,12 @@ Public Class SelectDatasources
                 dsn = _eds.Next
             Loop
         ElseIf WorkspaceFactory.IsArcInfoWorkspaceFactory(directory) Then
-            Dim coverage As Esri.EsriCoverage = Nothing
+            Dim coverage As EsriCoverage = Nothing
             _eds = directoryHelper.GetDirectoryDatasets(directory, _factory.ArcInfoWorkspaceFactory)
             dsn = _eds.Next
             Do Until dsn Is Nothing
                 ' Coverages are addressed as subfolders of the scanned folder.
-                coverage = New Esri.EsriCoverage(dsn.Name, directory.FullName & "\" & dsn.Name)
+                coverage = New EsriCoverage(dsn.Name, directory.FullName & "\" & dsn.Name)
                 datasources.Add(coverage)
                 dsn = _eds.Next
             Loop
@@ -109,7 +110,7 @@ Public Class SelectDatasources
         Dim directoryHelper As New ArcCommon.Layers.Directory
         Dim _eds As IEnumDatasetName = Nothing
         Dim dsn As IDatasetName
-        Dim dataset As Esri.EsriSDC
+        Dim dataset As EsriSDC
         If WorkspaceFactory.IsSDCWorkspaceFactory(path) Then
             _eds = directoryHelper.GetDirectoryDatasets(path, _factory.SDCFactory)
             dsn = _eds.Next
@@ -123,7 +124,7 @@ Public Class SelectDatasources
                     ' Each entry is built from the .sdc file name and path, not from fcn. A file
                     ' with no feature classes adds nothing, and a file with three adds three
                     ' entries with the same name and path.
-                    dataset = New Esri.EsriSDC(sdefile.Name, sdefile.FullName)
+                    dataset = New EsriSDC(sdefile.Name, sdefile.FullName)
                     datasources.Add(dataset)
                     fcn = iterfcn.Next
                 Loop
@@ -140,9 +141,9 @@ Public Class SelectDatasources
         Dim mxds As FileInfo()
         mxds = path.GetFiles("*.mxd")
         Dim mxd As FileInfo
-        Dim dataset As Esri.EsriFile
+        Dim dataset As EsriFile
         For Each mxd In mxds
-            dataset = New Esri.EsriFile(mxd.Name, mxd, Esri.EsriFile.FileType.MapDocument)
+            dataset = New EsriFile(mxd.Name, mxd, EsriFile.FileType.MapDocument)
             datasources.Add(dataset)
         Next
     End Sub
@@ -155,9 +156,9 @@ Public Class SelectDatasources
         Dim mfds As FileInfo()
         mfds = path.GetFiles("*.lyr")
         Dim mfd As FileInfo
-        Dim dataset As Esri.EsriFile
+        Dim dataset As EsriFile
         For Each mfd In mfds
-            dataset = New Esri.EsriFile(mfd.Name, mfd, Esri.EsriFile.FileType.LayerFile)
+            dataset = New EsriFile(mfd.Name, mfd, EsriFile.FileType.LayerFile)
             datasources.Add(dataset)
         Next
     End Sub
@@ -182,7 +183,7 @@ Public Class SelectDatasources
                     ' If one shapefile fails to open or to report its types, it is left out and
                     ' the scan moves on to the next dataset name.
                     Try
-                        Dim shapefile As Esri.EsriShapeFile
+                        Dim shapefile As EsriShapeFile
                         ' The dataset name carries no feature or geometry type, so the shapefile
                         ' is opened to read them. The workspace is reopened for every shapefile.
                         Dim ws As IWorkspace = _factory.ShapefileFactory.OpenFromFile(path.FullName, 0)
@@ -191,7 +192,7 @@ Public Class SelectDatasources
                         ' The dataset name has no extension, so ".shp" is appended. For example,
                         ' folder C:\data and name roads give C:\data\roads.shp.
                         Dim shapefilePath As New FileInfo(path.FullName & "\" & dsn.Name & ".shp")
-                        shapefile = New Esri.EsriShapeFile(shapefilePath.Name, shapefilePath.FullName, Types.EsriFeatureType.GetValue(featureClass.FeatureType), Types.EsriGeometryType.GetValue(featureClass.ShapeType))
+                        shapefile = New EsriShapeFile(shapefilePath.Name, shapefilePath.FullName, Types.EsriFeatureType.GetValue(featureClass.FeatureType), Types.EsriGeometryType.GetValue(featureClass.ShapeType))
                         datasources.Add(shapefile)
                     Catch ex As Exception
 
@@ -207,7 +208,7 @@ Public Class SelectDatasources
         Dim directoryHelper As New ArcCommon.Layers.Directory
         Dim _eds As IEnumDatasetName = Nothing
         Dim dsn As IDatasetName
-        Dim dataset As Esri.EsriFile
+        Dim dataset As EsriFile
         Dim ds As DataSource
         ' An exception anywhere in the CAD scan ends it. Entries added before the failure stay in
         ' the collection, and the caller still goes on to the SDC scan.
@@ -220,10 +221,10 @@ Public Class SelectDatasources
                     ' A CAD drawing is listed as a plain file. Any other CAD dataset is listed as
                     ' a feature dataset over the same file.
                     If dsn.Type = esriDatasetType.esriDTCadDrawing Then
-                        ds = New Esri.EsriFile(cadfile.Name, cadfile, Esri.EsriFile.FileType.CadDrawing)
+                        ds = New EsriFile(cadfile.Name, cadfile, EsriFile.FileType.CadDrawing)
                         datasources.Add(ds)
                     Else
-                        ds = New Esri.EsriCADDataset(cadfile.Name, cadfile.FullName)
+                        ds = New EsriCADDataset(cadfile.Name, cadfile.FullName)
                         datasources.Add(ds)
                     End If
                     dsn = _eds.Next
@@ -391,39 +392,39 @@ Public Class SelectDatasources
                 datasource = Nothing
                 Select Case dialogDatset.DataType
                     Case My.Resources.SDCFeatureDataset.ToLower
-                        datasource = New Esri.EsriSDC(dialogDatset.DatasetNameString, New FileInfo(dialogDatset.Database))
+                        datasource = New EsriSDC(dialogDatset.DatasetNameString, New FileInfo(dialogDatset.Database))
                     Case My.Resources.Layer.ToLower
-                        datasource = New Esri.EsriFile(dialogDatset.DatasetNameString, New FileInfo(dialogDatset.Database), Esri.EsriFile.FileType.LayerFile)
+                        datasource = New EsriFile(dialogDatset.DatasetNameString, New FileInfo(dialogDatset.Database), EsriFile.FileType.LayerFile)
                     Case My.Resources.MapDocument.ToLower
-                        datasource = New Esri.EsriFile(dialogDatset.DatasetNameString, New FileInfo(dialogDatset.Database), Esri.EsriFile.FileType.MapDocument)
+                        datasource = New EsriFile(dialogDatset.DatasetNameString, New FileInfo(dialogDatset.Database), EsriFile.FileType.MapDocument)
                     Case My.Resources.Shapefile.ToLower
                         Dim featureClass = CType(dialogDatset.Dataset, IFeatureClass)
-                        datasource = New Esri.EsriShapeFile(dialogDatset.DatasetNameString, New FileInfo(dialogDatset.Database), Types.EsriFeatureType.GetValue(featureClass.FeatureType), Types.EsriGeometryType.GetValue(featureClass.ShapeType))
+                        datasource = New EsriShapeFile(dialogDatset.DatasetNameString, New FileInfo(dialogDatset.Database), Types.EsriFeatureType.GetValue(featureClass.FeatureType), Types.EsriGeometryType.GetValue(featureClass.ShapeType))
                     Case My.Resources.Coverage.ToLower
                         Dim coverageDatasetName As IDatasetName = dialogDatset.Dataset.FullName
                         Dim coverageName As ICoverageName = coverageDatasetName
-                        datasource = New Esri.EsriCoverage(dialogDatset.DatasetNameString, New DirectoryInfo(dialogDatset.Database), Types.EsriCoverageType.GetValue(coverageName.CoverageType))
+                        datasource = New EsriCoverage(dialogDatset.DatasetNameString, New DirectoryInfo(dialogDatset.Database), Types.EsriCoverageType.GetValue(coverageName.CoverageType))
                     Case My.Resources.CADFeatureDataset.ToLower
-                        datasource = New Esri.EsriCADDataset(dialogDatset.DatasetNameString, New FileInfo(dialogDatset.Database))
+                        datasource = New EsriCADDataset(dialogDatset.DatasetNameString, New FileInfo(dialogDatset.Database))
                     Case My.Resources.CADDrawing.ToLower
-                        datasource = New Esri.EsriFile(dialogDatset.DatasetNameString, New FileInfo(dialogDatset.Database), Esri.EsriFile.FileType.CadDrawing)
+                        datasource = New EsriFile(dialogDatset.DatasetNameString, New FileInfo(dialogDatset.Database), EsriFile.FileType.CadDrawing)
                     Case My.Resources.TINDataset.ToLower
-                        datasource = New Esri.EsriTin(dialogDatset.DatasetNameString, New DirectoryInfo(dialogDatset.Database))
+                        datasource = New EsriTin(dialogDatset.DatasetNameString, New DirectoryInfo(dialogDatset.Database))
                     Case My.Resources.VPFCoverage.ToLower
                         ' VPF coverages also take their folder from the workspace path rather than
                         ' from Database.
-                        datasource = New Esri.EsriVPF(dialogDatset.DatasetNameString, New DirectoryInfo(dialogDatset.Dataset.Workspace.PathName))
+                        datasource = New EsriVPF(dialogDatset.DatasetNameString, New DirectoryInfo(dialogDatset.Dataset.Workspace.PathName))
                     Case My.Resources.RasterDataset.ToLower
                         Dim rasterDataset = CType(dialogDatset.Dataset, IRasterDataset)
                         ' Only Grid and RPF formats produce an entry. Any other raster format
                         ' leaves datasource as Nothing, and the pick is dropped.
                         Select Case rasterDataset.Format.ToLower
                             Case My.Resources.Grid.ToLower
-                                datasource = New Esri.EsriDirectoryRasterDataset(dialogDatset.DatasetNameString, New DirectoryInfo(dialogDatset.Database), Esri.EsriDirectoryRasterDataset.EsriRasterFormatType.Grid, rasterDataset.CompressionType, rasterDataset.Format)
+                                datasource = New EsriDirectoryRasterDataset(dialogDatset.DatasetNameString, New DirectoryInfo(dialogDatset.Database), EsriDirectoryRasterDataset.EsriRasterFormatType.Grid, rasterDataset.CompressionType, rasterDataset.Format)
                             Case My.Resources.RPF.ToLower
                                 ' RPF rasters take their folder from the dataset's workspace path
                                 ' rather than from Database.
-                                datasource = New Esri.EsriDirectoryRasterDataset(dialogDatset.DatasetNameString, New DirectoryInfo(dialogDatset.Dataset.Workspace.PathName), Esri.EsriDirectoryRasterDataset.EsriRasterFormatType.RPF, rasterDataset.CompressionType, rasterDataset.Format)
+                                datasource = New EsriDirectoryRasterDataset(dialogDatset.DatasetNameString, New DirectoryInfo(dialogDatset.Dataset.Workspace.PathName), EsriDirectoryRasterDataset.EsriRasterFormatType.RPF, rasterDataset.CompressionType, rasterDataset.Format)
                         End Select
                     ' Types not named above are accepted only from file geodatabase, personal
                     ' geodatabase or SDE workspaces. Within those, only the four dataset types

@@ -308,7 +308,7 @@ Partial Public Class MapControl : Inherits Map.MapControl
   End Sub
 
   Public Overrides Function DragDataSource(ByVal dataSources As BusinessLayer.DataSources.DataSourceCollection) As IDataObject
-    Dim operations As New ArcEngine.External.Operations
+    Dim operations As New External.Operations
 
     Dim dataObject As IDataObject
     dataObject = operations.CreateCustomDragDataObject(dataSources)
@@ -327,7 +327,7 @@ Partial Public Class MapControl : Inherits Map.MapControl
   End Function
 
   Public Overrides Function DataSourceExists(ByVal datasource As BusinessLayer.DataSources.IDataSource) As Boolean
-    Dim operations As New ArcEngine.External.Operations
+    Dim operations As New External.Operations
     Return operations.DataSourceExists(datasource)
   End Function
 

@@ -11,7 +11,7 @@ Namespace Tools
     ''' Base for the zoom tools: implements ICommand and ITool with empty or default members, so
     ''' subclasses override only the mouse handlers they need.
     ''' </summary>
-    Friend MustInherit Class Zoom
+    Public MustInherit Class Zoom
         Implements ICommand, ITool
 
 #Region " Private Declarations "
@@ -43,7 +43,23 @@ Namespace Tools
 
         Protected AssmemblyName As String
 
+        ''' <summary>
+        ''' The map control the tool works on, set by the tools in OnCreate.
+        ''' </summary>
+        Protected Property MapControl As IMapControl2
+
+        ''' <summary>
+        ''' The cursor of a tool that has no zoom cursors.
+        ''' </summary>
+        Protected Property ActionCursor As System.Windows.Forms.Cursor
+
+        Protected MustOverride ReadOnly Property ArcAssemblyName() As String
+
 #End Region
+
+        Public Sub New()
+            HookHelper = New HookHelper
+        End Sub
 
         Public Sub New(ByVal iconBaseName As String)
             Dim strNames() As String = Me.GetType.Assembly.GetManifestResourceNames
@@ -51,10 +67,10 @@ Namespace Tools
             ' Cursors are loaded only when the assembly has manifest resources; otherwise both
             ' stay Nothing.
             If strNames.GetLength(0) > 0 Then
-                ZoomCur = New Cursor(Me.GetType(), "Galrono.Compass.Map.ArcEngine." & iconBaseName & ".cur")
+                ZoomCur = New Cursor(Me.GetType().Assembly.GetManifestResourceStream("Galrono.Compass.Map.ArcEngine." & iconBaseName & ".cur"))
                 ' The base name appears twice in the move cursor name, so "ZoomIn" needs a
                 ' resource ending in "ZoomInMoveZoomIn.cur".
-                MoveZoomCur = New Cursor(Me.GetType(), "Galrono.Compass.Map.ArcEngine." & iconBaseName & "Move" & iconBaseName & ".cur")
+                MoveZoomCur = New Cursor(Me.GetType().Assembly.GetManifestResourceStream("Galrono.Compass.Map.ArcEngine." & iconBaseName & "Move" & iconBaseName & ".cur"))
             End If
             HookHelper = New HookHelper
         End Sub
@@ -63,6 +79,9 @@ Namespace Tools
 
         Public ReadOnly Property Cursor() As Integer Implements ESRI.ArcGIS.SystemUI.ITool.Cursor
             Get
+                If ActionCursor IsNot Nothing Then
+                    Return ActionCursor.Handle.ToInt32
+                End If
                 If IsMouseDown Then
                     ' The framework takes the cursor handle as a 32-bit integer.
                     Return MoveZoomCur.Handle.ToInt32
@@ -71,7 +90,7 @@ Namespace Tools
             End Get
         End Property
 
-        Public Function Deactivate() As Boolean Implements ESRI.ArcGIS.SystemUI.ITool.Deactivate
+        Public Overridable Function Deactivate() As Boolean Implements ESRI.ArcGIS.SystemUI.ITool.Deactivate
             Return True
         End Function
 
@@ -173,7 +192,7 @@ Namespace Tools
             End Get
         End Property
 
-        Public Sub OnClick() Implements ESRI.ArcGIS.SystemUI.ICommand.OnClick
+        Public Overridable Sub OnClick() Implements ESRI.ArcGIS.SystemUI.ICommand.OnClick
 
         End Sub
 

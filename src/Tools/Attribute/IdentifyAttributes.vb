@@ -8,9 +8,19 @@ Imports Galrono.Compass.Map.Arccommon.Proxy
 
 Namespace Tools.Attribute
 ''' <summary>
-''' Declares no members.
+''' Identifies the features under a click and shows them in the information form.
 ''' </summary>
-Public Class IdentifyAttributes
+Public Class Identify
+
+    Private ReadOnly MapControl As ESRI.ArcGIS.Controls.IMapControl2
+
+    Public Sub New(ByVal mapControl As ESRI.ArcGIS.Controls.IMapControl2)
+        Me.MapControl = mapControl
+    End Sub
+
+    Public Sub IdentifyFeatures(ByVal x As Integer, ByVal y As Integer)
+        Throw New NotImplementedException("issue 7")
+    End Sub
 
 End Class
 End Namespace

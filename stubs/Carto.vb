@@ -1,0 +1,424 @@
+' Stand-in for ArcObjects (ArcGIS Engine) ESRI.ArcGIS.Carto: a small working substitute
+' with only the members the plug-in calls. It is not the engine.
+Imports ESRI.ArcGIS.Display
+Imports ESRI.ArcGIS.esriSystem
+Imports ESRI.ArcGIS.Geodatabase
+Imports ESRI.ArcGIS.Geometry
+
+Namespace ESRI.ArcGIS.Carto
+
+    <Flags>
+    Public Enum esriViewDrawPhase
+        esriViewGeoSelection = 4
+        esriViewGraphics = 8
+        esriViewGraphicSelection = 16
+        esriViewForeground = 64
+    End Enum
+
+    Public Enum esriSelectionResultEnum
+        esriSelectionResultNew = 0
+    End Enum
+
+#Region "Layers"
+
+    Public Interface ILayer
+        Property Name As String
+        Property Visible As Boolean
+    End Interface
+
+    Public Interface IFeatureLayer
+        Inherits ILayer
+        Property FeatureClass As IFeatureClass
+        Property Selectable As Boolean
+    End Interface
+
+    Public Interface IRasterLayer
+        Inherits ILayer
+    End Interface
+
+    Public Interface IGroupLayer
+        Inherits ILayer
+    End Interface
+
+    Public Interface ICompositeLayer
+        ReadOnly Property Count As Integer
+        ReadOnly Property Layer(index As Integer) As ILayer
+    End Interface
+
+    Public Interface IGraphicsLayer
+    End Interface
+
+    Public Interface IFeatureSelection
+        ReadOnly Property SelectionSet As ISelectionSet
+        Property SelectionSymbol As ISymbol
+        Property SetSelectionSymbol As Boolean
+        Sub Clear()
+    End Interface
+
+    Public Interface IEnumLayer
+        Function [Next]() As ILayer
+        Sub Reset()
+    End Interface
+
+    Public Interface ILayerFactoryHelper
+        Function CreateLayersFromName(name As IName) As IEnumLayer
+    End Interface
+
+    Public Class LayerFactoryHelperClass
+        Implements ILayerFactoryHelper
+
+        Public Function CreateLayersFromName(name As IName) As IEnumLayer Implements ILayerFactoryHelper.CreateLayersFromName
+            Throw New NotImplementedException("issue 10")
+        End Function
+    End Class
+
+#End Region
+
+#Region "Elements"
+
+    Public Interface IElement
+        Property Geometry As IGeometry
+    End Interface
+
+    Public Interface IElementProperties
+        Property Name As String
+    End Interface
+
+    Public Interface IGraphicElement
+    End Interface
+
+    Public Interface IMarkerElement
+    End Interface
+
+    Public Interface ILineElement
+    End Interface
+
+    Public Interface IPolygonElement
+    End Interface
+
+    Public Interface IFillShapeElement
+        Property Symbol As IFillSymbol
+    End Interface
+
+    Public Interface IEnumElement
+        Function [Next]() As IElement
+        Sub Reset()
+    End Interface
+
+    Public Interface IElementCollection
+        ReadOnly Property Count As Integer
+        Sub Add(element As IElement, Optional data As Object = Nothing)
+        Sub QueryItem(index As Integer, ByRef element As IElement, ByRef data As Object)
+    End Interface
+
+    ' Shared part of the graphic elements: a geometry and a name.
+    Public MustInherit Class GraphicElement
+        Implements IElement, IElementProperties, IGraphicElement
+
+        Public Property Geometry As IGeometry Implements IElement.Geometry
+        Public Property Name As String Implements IElementProperties.Name
+    End Class
+
+    Public Class MarkerElement
+        Inherits GraphicElement
+        Implements IMarkerElement
+    End Class
+
+    Public Class LineElement
+        Inherits GraphicElement
+        Implements ILineElement
+    End Class
+
+    Public Class PolygonElement
+        Inherits GraphicElement
+        Implements IPolygonElement, IFillShapeElement
+
+        Public Property Symbol As IFillSymbol = New SimpleFillSymbolClass Implements IFillShapeElement.Symbol
+    End Class
+
+    ' Enumerates a copy of a list of elements.
+    Public Class EnumElement
+        Implements IEnumElement
+
+        Private ReadOnly Items As List(Of IElement)
+        Private Position As Integer
+
+        Public Sub New(items As IEnumerable(Of IElement))
+            Me.Items = New List(Of IElement)(items)
+        End Sub
+
+        Public Function [Next]() As IElement Implements IEnumElement.Next
+            If Position >= Items.Count Then Return Nothing
+            Position += 1
+            Return Items(Position - 1)
+        End Function
+
+        Public Sub Reset() Implements IEnumElement.Reset
+            Position = 0
+        End Sub
+    End Class
+
+    Public Class ElementCollectionClass
+        Implements IElementCollection
+
+        Private ReadOnly Elements As New List(Of IElement)
+        Private ReadOnly Data As New List(Of Object)
+
+        Public ReadOnly Property Count As Integer Implements IElementCollection.Count
+            Get
+                Return Elements.Count
+            End Get
+        End Property
+
+        Public Sub Add(element As IElement, Optional data As Object = Nothing) Implements IElementCollection.Add
+            Elements.Add(element)
+            Me.Data.Add(data)
+        End Sub
+
+        Public Sub QueryItem(index As Integer, ByRef element As IElement, ByRef data As Object) Implements IElementCollection.QueryItem
+            element = Elements(index)
+            data = Me.Data(index)
+        End Sub
+    End Class
+
+#End Region
+
+#Region "Selection"
+
+    Public Interface ISelectionEnvironment
+        Property AreaSelectionMethod As esriSpatialRelEnum
+        Property CombinationMethod As esriSelectionResultEnum
+    End Interface
+
+    Public Class SelectionEnvironment
+        Implements ISelectionEnvironment
+
+        Public Property AreaSelectionMethod As esriSpatialRelEnum = esriSpatialRelEnum.esriSpatialRelIntersects Implements ISelectionEnvironment.AreaSelectionMethod
+        Public Property CombinationMethod As esriSelectionResultEnum = esriSelectionResultEnum.esriSelectionResultNew Implements ISelectionEnvironment.CombinationMethod
+    End Class
+
+#End Region
+
+#Region "Map"
+
+    Public Interface IMap
+        Property Name As String
+        ReadOnly Property Layer(index As Integer) As ILayer
+        ReadOnly Property LayerCount As Integer
+        ReadOnly Property SelectionCount As Integer
+        Property SpatialReference As ISpatialReference
+        Sub AddLayer(layer As ILayer)
+        Sub ClearLayers()
+        Sub ClearSelection()
+        Sub MoveLayer(layer As ILayer, toIndex As Integer)
+        Sub SelectByShape(shape As IGeometry, env As ISelectionEnvironment, justOne As Boolean)
+        ' Not an ArcObjects member; the plug-in calls it (sets the layer's Visible).
+        Sub ShowHideLayer(layer As ILayer, visible As Boolean)
+    End Interface
+
+    Public Interface IActiveView
+        Property Extent As IEnvelope
+        ReadOnly Property FocusMap As IMap
+        Property FullExtent As IEnvelope
+        ReadOnly Property ScreenDisplay As IScreenDisplay
+        Sub PartialRefresh(phase As esriViewDrawPhase, data As Object, envelope As IEnvelope)
+        Sub Refresh()
+    End Interface
+
+    Public Interface IGraphicsContainer
+        Sub AddElement(element As IElement, zorder As Integer)
+        Sub DeleteElement(element As IElement)
+        Sub DeleteAllElements()
+        ' Not an ArcObjects member; the plug-in calls it (the elements, in the order added).
+        ReadOnly Property Elements As IEnumElement
+    End Interface
+
+    Public Delegate Sub IActiveViewEvents_ItemAddedEventHandler(Item As Object)
+    Public Delegate Sub IActiveViewEvents_SpatialReferenceChangedEventHandler()
+
+    Public Interface IActiveViewEvents_Event
+        Event ItemAdded As IActiveViewEvents_ItemAddedEventHandler
+        Event SpatialReferenceChanged As IActiveViewEvents_SpatialReferenceChangedEventHandler
+    End Interface
+
+    ' The map: its layers (index 0 on top), spatial reference, visible extent and graphics.
+    Public Class Map
+        Implements IMap, IActiveView, IGraphicsContainer, IActiveViewEvents_Event
+
+        Public Event ItemAdded As IActiveViewEvents_ItemAddedEventHandler Implements IActiveViewEvents_Event.ItemAdded
+        Public Event SpatialReferenceChanged As IActiveViewEvents_SpatialReferenceChangedEventHandler Implements IActiveViewEvents_Event.SpatialReferenceChanged
+
+        Private ReadOnly Layers As New List(Of ILayer)
+        Private ReadOnly GraphicElements As New List(Of IElement)
+        Private mSpatialReference As ISpatialReference = New UnknownCoordinateSystemClass
+        Private mExtent As IEnvelope = New Envelope
+        Private mFullExtent As IEnvelope
+        Private ReadOnly mScreenDisplay As ScreenDisplay
+
+        ' The control that shows the map; it is repainted on Refresh.
+        Friend Property Host As Control
+
+        Public Sub New()
+            Transformation = New Global.ESRI.ArcGIS.Display.DisplayTransformation(Function() mExtent)
+            mScreenDisplay = New ScreenDisplay(Transformation)
+        End Sub
+
+        Friend ReadOnly Property Transformation As Global.ESRI.ArcGIS.Display.DisplayTransformation
+
+        Public Property Name As String = "Map" Implements IMap.Name
+
+        Public ReadOnly Property Layer(index As Integer) As ILayer Implements IMap.Layer
+            Get
+                Return Layers(index)
+            End Get
+        End Property
+
+        Public ReadOnly Property LayerCount As Integer Implements IMap.LayerCount
+            Get
+                Return Layers.Count
+            End Get
+        End Property
+
+        Public Sub AddLayer(layer As ILayer) Implements IMap.AddLayer
+            InsertLayer(layer, 0)
+        End Sub
+
+        Friend Sub InsertLayer(layer As ILayer, index As Integer)
+            Layers.Insert(Math.Max(0, Math.Min(index, Layers.Count)), layer)
+            mFullExtent = Nothing
+            RaiseEvent ItemAdded(layer)
+        End Sub
+
+        Public Sub ClearLayers() Implements IMap.ClearLayers
+            Layers.Clear()
+            mFullExtent = Nothing
+        End Sub
+
+        Public Sub MoveLayer(layer As ILayer, toIndex As Integer) Implements IMap.MoveLayer
+            If Not Layers.Remove(layer) Then Return
+            Layers.Insert(Math.Max(0, Math.Min(toIndex, Layers.Count)), layer)
+        End Sub
+
+        Public Sub ShowHideLayer(layer As ILayer, visible As Boolean) Implements IMap.ShowHideLayer
+            layer.Visible = visible
+        End Sub
+
+        ' Feature selections of every layer, group layers included.
+        Private Iterator Function SelectionLayers(items As IEnumerable(Of ILayer)) As IEnumerable(Of IFeatureSelection)
+            For Each item As ILayer In items
+                If TypeOf item Is ICompositeLayer Then
+                    Dim composite As ICompositeLayer = CType(item, ICompositeLayer)
+                    Dim children As New List(Of ILayer)
+                    For i As Integer = 0 To composite.Count - 1
+                        children.Add(composite.Layer(i))
+                    Next
+                    For Each child As IFeatureSelection In SelectionLayers(children)
+                        Yield child
+                    Next
+                ElseIf TypeOf item Is IFeatureSelection Then
+                    Yield CType(item, IFeatureSelection)
+                End If
+            Next
+        End Function
+
+        Public ReadOnly Property SelectionCount As Integer Implements IMap.SelectionCount
+            Get
+                Dim count As Integer = 0
+                For Each selection As IFeatureSelection In SelectionLayers(Layers)
+                    If selection.SelectionSet IsNot Nothing Then count += selection.SelectionSet.Count
+                Next
+                Return count
+            End Get
+        End Property
+
+        Public Sub ClearSelection() Implements IMap.ClearSelection
+            For Each selection As IFeatureSelection In SelectionLayers(Layers)
+                selection.Clear()
+            Next
+        End Sub
+
+        Public Sub SelectByShape(shape As IGeometry, env As ISelectionEnvironment, justOne As Boolean) Implements IMap.SelectByShape
+            Throw New NotImplementedException("issue 6")
+        End Sub
+
+        Public Property SpatialReference As ISpatialReference Implements IMap.SpatialReference
+            Get
+                Return mSpatialReference
+            End Get
+            Set(value As ISpatialReference)
+                mSpatialReference = value
+                RaiseEvent SpatialReferenceChanged()
+            End Set
+        End Property
+
+        ' A copy of the visible extent; setting it copies the given envelope.
+        Public Property Extent As IEnvelope Implements IActiveView.Extent
+            Get
+                Return mExtent.Envelope
+            End Get
+            Set(value As IEnvelope)
+                If value IsNot Nothing Then mExtent = value.Envelope
+            End Set
+        End Property
+
+        ' The union of the extents of the layers that are geodatasets (else the visible extent),
+        ' kept until the layers change, so changes made to it stay.
+        Public Property FullExtent As IEnvelope Implements IActiveView.FullExtent
+            Get
+                If mFullExtent Is Nothing Then
+                    Dim union As New Envelope
+                    For Each item As ILayer In Layers
+                        If TypeOf item Is IGeoDataset Then union.Union(CType(item, IGeoDataset).Extent)
+                    Next
+                    If union.IsEmpty Then union.Union(mExtent)
+                    mFullExtent = union
+                End If
+                Return mFullExtent
+            End Get
+            Set(value As IEnvelope)
+                mFullExtent = value
+            End Set
+        End Property
+
+        Public ReadOnly Property FocusMap As IMap Implements IActiveView.FocusMap
+            Get
+                Return Me
+            End Get
+        End Property
+
+        Public ReadOnly Property ScreenDisplay As IScreenDisplay Implements IActiveView.ScreenDisplay
+            Get
+                Return mScreenDisplay
+            End Get
+        End Property
+
+        Public Sub PartialRefresh(phase As esriViewDrawPhase, data As Object, envelope As IEnvelope) Implements IActiveView.PartialRefresh
+            Refresh()
+        End Sub
+
+        Public Sub Refresh() Implements IActiveView.Refresh
+            If Host IsNot Nothing Then Host.Invalidate()
+        End Sub
+
+        Public Sub AddElement(element As IElement, zorder As Integer) Implements IGraphicsContainer.AddElement
+            GraphicElements.Add(element)
+        End Sub
+
+        Public Sub DeleteElement(element As IElement) Implements IGraphicsContainer.DeleteElement
+            GraphicElements.Remove(element)
+        End Sub
+
+        Public Sub DeleteAllElements() Implements IGraphicsContainer.DeleteAllElements
+            GraphicElements.Clear()
+        End Sub
+
+        Public ReadOnly Property Elements As IEnumElement Implements IGraphicsContainer.Elements
+            Get
+                Return New EnumElement(GraphicElements)
+            End Get
+        End Property
+    End Class
+
+#End Region
+
+End Namespace
