@@ -6,6 +6,8 @@ Namespace ESRI.ArcGIS.Geometry
         ReadOnly Property Envelope As IEnvelope
         ReadOnly Property IsEmpty As Boolean
         Property SpatialReference As ISpatialReference
+        ' Projects the geometry into another spatial reference (ProjNET does the work).
+        Sub Project(newReferenceSystem As ISpatialReference)
     End Interface
 
     Public Interface IPoint
@@ -142,6 +144,14 @@ Namespace ESRI.ArcGIS.Geometry
             mY = y
         End Sub
 
+        Public Sub Project(newReferenceSystem As ISpatialReference) Implements IGeometry.Project
+            If Not IsEmpty Then
+                Dim xy = SpatialReferences.Project(mX, mY, SpatialReference, newReferenceSystem)
+                PutCoords(xy(0), xy(1))
+            End If
+            SpatialReference = newReferenceSystem
+        End Sub
+
         Public ReadOnly Property IsEmpty As Boolean Implements IGeometry.IsEmpty
             Get
                 Return Double.IsNaN(mX) OrElse Double.IsNaN(mY)
@@ -167,6 +177,19 @@ Namespace ESRI.ArcGIS.Geometry
         Private mYMax As Double = Double.NaN
 
         Public Property SpatialReference As ISpatialReference Implements IGeometry.SpatialReference
+
+        ' The box around the projected corners.
+        Public Sub Project(newReferenceSystem As ISpatialReference) Implements IGeometry.Project
+            If Not IsEmpty Then
+                Dim box As New Envelope
+                For Each corner As Double() In New List(Of Double()) From {New Double() {mXMin, mYMin}, New Double() {mXMin, mYMax}, New Double() {mXMax, mYMin}, New Double() {mXMax, mYMax}}
+                    Dim xy = SpatialReferences.Project(corner(0), corner(1), SpatialReference, newReferenceSystem)
+                    box.Union(New Envelope With {.XMin = xy(0), .YMin = xy(1), .XMax = xy(0), .YMax = xy(1)})
+                Next
+                PutCoords(box.XMin, box.YMin, box.XMax, box.YMax)
+            End If
+            SpatialReference = newReferenceSystem
+        End Sub
 
         Public Property XMin As Double Implements IEnvelope.XMin
             Get
@@ -350,6 +373,14 @@ Namespace ESRI.ArcGIS.Geometry
 
         Public Sub AddPoint(p As IPoint) Implements IPointCollection.AddPoint
             Points.Add(p)
+        End Sub
+
+        Public Sub Project(newReferenceSystem As ISpatialReference) Implements IGeometry.Project
+            For Each p As IPoint In Points
+                p.SpatialReference = SpatialReference
+                p.Project(newReferenceSystem)
+            Next
+            SpatialReference = newReferenceSystem
         End Sub
 
         Public ReadOnly Property IsEmpty As Boolean Implements IGeometry.IsEmpty
