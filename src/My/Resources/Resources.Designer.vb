@@ -46,7 +46,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to 4.
+        '''  Looks up a localized string similar to ESRI CAD Dataset.
         '''</summary>
         Friend ReadOnly Property CADDataset() As String
             Get
@@ -55,7 +55,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to 2.
+        '''  Looks up a localized string similar to ESRI CAD Drawing.
         '''</summary>
         Friend ReadOnly Property CADDrawing() As String
             Get
@@ -100,7 +100,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to esriBrowselementCoverage.
+        '''  Looks up a localized string similar to ESRI Coverage.
         '''</summary>
         Friend ReadOnly Property ESRICoverage() As String
             Get
@@ -109,7 +109,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to esriBrowselementFeatureClass.
+        '''  Looks up a localized string similar to ESRI Feature Class.
         '''</summary>
         Friend ReadOnly Property ESRIFeatureClass() As String
             Get
@@ -118,7 +118,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to esriBrowselementFeatureDataset.
+        '''  Looks up a localized string similar to ESRI Feature Dataset.
         '''</summary>
         Friend ReadOnly Property ESRIFeatureDataset() As String
             Get
@@ -127,7 +127,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to esriBrowselementGridDataset.
+        '''  Looks up a localized string similar to ESRI Grid Dataset.
         '''</summary>
         Friend ReadOnly Property ESRIGridDataset() As String
             Get
@@ -136,7 +136,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to esriBrowselementLayerFile.
+        '''  Looks up a localized string similar to ESRI Layer File.
         '''</summary>
         Friend ReadOnly Property ESRILayerFile() As String
             Get
@@ -145,7 +145,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to esriBrowselementMapDocument.
+        '''  Looks up a localized string similar to ESRI Map Document.
         '''</summary>
         Friend ReadOnly Property ESRIMapDocument() As String
             Get
@@ -154,7 +154,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to esriBrowselementRasterCatalog.
+        '''  Looks up a localized string similar to ESRI Raster Catalog.
         '''</summary>
         Friend ReadOnly Property ESRIRasterCatalog() As String
             Get
@@ -163,7 +163,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to esriBrowselementRasterDataset.
+        '''  Looks up a localized string similar to ESRI Raster Dataset.
         '''</summary>
         Friend ReadOnly Property ESRIRasterDataset() As String
             Get
@@ -172,7 +172,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to esriBrowselementRpfDataset.
+        '''  Looks up a localized string similar to ESRI RPF Dataset.
         '''</summary>
         Friend ReadOnly Property ESRIRpfDataset() As String
             Get
@@ -181,7 +181,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to esriBrowselementSDCDataset.
+        '''  Looks up a localized string similar to ESRI SDC Dataset.
         '''</summary>
         Friend ReadOnly Property ESRISDCDataset() As String
             Get
@@ -190,7 +190,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to esriBrowselementShapefile.
+        '''  Looks up a localized string similar to ESRI Shapefile.
         '''</summary>
         Friend ReadOnly Property ESRIShapefile() As String
             Get
@@ -199,7 +199,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to esriBrowselementTinDataset.
+        '''  Looks up a localized string similar to ESRI TIN Dataset.
         '''</summary>
         Friend ReadOnly Property ESRITinDataset() As String
             Get
@@ -208,7 +208,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to esriBrowselementVpfDataset.
+        '''  Looks up a localized string similar to ESRI VPF Dataset.
         '''</summary>
         Friend ReadOnly Property ESRIVpfDataset() As String
             Get
@@ -217,7 +217,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to 16.
+        '''  Looks up a localized string similar to file geodatabase.
         '''</summary>
         Friend ReadOnly Property FileGeodatabase() As String
             Get
@@ -262,7 +262,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to 6.
+        '''  Looks up a localized string similar to GRID.
         '''</summary>
         Friend ReadOnly Property Grid() As String
             Get
@@ -289,7 +289,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to 12.
+        '''  Looks up a localized string similar to personal geodatabase.
         '''</summary>
         Friend ReadOnly Property PersonalGeodatabase() As String
             Get
@@ -343,7 +343,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to esriBrowselementRPF.
+        '''  Looks up a localized string similar to RPF.
         '''</summary>
         Friend ReadOnly Property RPF() As String
             Get
@@ -361,7 +361,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to esriBrowselementSDEConnectionFile.
+        '''  Looks up a localized string similar to spatial database connection.
         '''</summary>
         Friend ReadOnly Property SDEConnection() As String
             Get
