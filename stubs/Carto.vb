@@ -347,17 +347,20 @@ Namespace ESRI.ArcGIS.Carto
             End Get
             Set(value As ISpatialReference)
                 mSpatialReference = value
+                mExtent.SpatialReference = value
                 RaiseEvent SpatialReferenceChanged()
             End Set
         End Property
 
-        ' A copy of the visible extent; setting it copies the given envelope.
+        ' A copy of the visible extent, in the map's spatial reference; setting it copies the
+        ' given envelope.
         Public Property Extent As IEnvelope Implements IActiveView.Extent
             Get
                 Return mExtent.Envelope
             End Get
             Set(value As IEnvelope)
                 If value IsNot Nothing Then mExtent = value.Envelope
+                mExtent.SpatialReference = mSpatialReference
             End Set
         End Property
 

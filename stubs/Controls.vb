@@ -186,17 +186,79 @@ Namespace ESRI.ArcGIS.Controls
             mMap.Refresh()
         End Sub
 
+        ' A tracking call cannot wait for the gesture here: it returns what the control has
+        ' recorded of the gesture (AxMapControl hands it the presses, moves and releases).
+        ' A line or an area is sketched by clicking its vertices and ends with a double-click;
+        ' until then TrackLine and TrackPolygon return Nothing.
         Public Function TrackLine() As IGeometry Implements IMapControl2.TrackLine
-            Throw New NotImplementedException("issue 5")
+            Return TrackSketch(New Polyline, 2)
         End Function
 
         Public Function TrackPolygon() As IGeometry Implements IMapControl2.TrackPolygon
-            Throw New NotImplementedException("issue 5")
+            Return TrackSketch(New Polygon, 3)
         End Function
 
+        ' The box from the press to where the mouse is now (a click gives a box of no size).
+        ' When the mouse is released away from the press, the press is handed to the tool again
+        ' so that it tracks the whole box.
         Public Function TrackRectangle() As IEnvelope Implements IMapControl2.TrackRectangle
-            Throw New NotImplementedException("issue 5")
+            Dim box As New Envelope
+            If PressPoint IsNot Nothing Then box.PutCoords(PressPoint.X, PressPoint.Y, DragPoint.X, DragPoint.Y)
+            box.SpatialReference = mMap.SpatialReference
+            RectangleTracked = True
+            Return box
         End Function
+
+        Private ReadOnly Sketch As New List(Of IPoint)
+        Private SketchFinished As Boolean
+        Private PressPixel As System.Drawing.Point
+        Private PressPoint As IPoint
+        Private DragPoint As IPoint
+        Private RectangleTracked As Boolean
+
+        Private Function TrackSketch(shape As PointCollectionGeometry, leastPoints As Integer) As IGeometry
+            If Not SketchFinished OrElse Sketch.Count < leastPoints Then Return Nothing
+            For Each p As IPoint In Sketch
+                shape.AddPoint(p)
+            Next
+            shape.SpatialReference = mMap.SpatialReference
+            Sketch.Clear()
+            Return shape
+        End Function
+
+        Private Function ToMapPoint(x As Integer, y As Integer) As IPoint
+            Return mMap.ScreenDisplay.DisplayTransformation.ToMapPoint(x, y)
+        End Function
+
+        ' A press adds a vertex to the sketch (a second press on the same spot adds none); the
+        ' press of a double-click ends it. The next press after that starts a new sketch.
+        Friend Sub Press(button As Integer, shift As Integer, x As Integer, y As Integer, clicks As Integer)
+            Dim p As IPoint = ToMapPoint(x, y)
+            If SketchFinished Then Sketch.Clear()
+            If Sketch.Count = 0 OrElse Sketch(Sketch.Count - 1).X <> p.X OrElse Sketch(Sketch.Count - 1).Y <> p.Y Then Sketch.Add(p)
+            SketchFinished = clicks >= 2
+            PressPixel = New System.Drawing.Point(x, y)
+            PressPoint = p
+            DragPoint = p
+            RectangleTracked = False
+            If CurrentTool IsNot Nothing Then CurrentTool.OnMouseDown(button, shift, x, y)
+        End Sub
+
+        Friend Sub Move(x As Integer, y As Integer)
+            If PressPoint IsNot Nothing Then DragPoint = ToMapPoint(x, y)
+        End Sub
+
+        Friend Sub Release(button As Integer, shift As Integer, x As Integer, y As Integer)
+            If PressPoint IsNot Nothing Then
+                DragPoint = ToMapPoint(x, y)
+                If RectangleTracked AndAlso CurrentTool IsNot Nothing AndAlso (DragPoint.X <> PressPoint.X OrElse DragPoint.Y <> PressPoint.Y) Then
+                    CurrentTool.OnMouseDown(button, shift, PressPixel.X, PressPixel.Y)
+                End If
+            End If
+            PressPoint = Nothing
+            RectangleTracked = False
+            If CurrentTool IsNot Nothing Then CurrentTool.OnMouseUp(button, shift, x, y)
+        End Sub
 
         ' The tool that receives mouse and key input; the one it replaces is deactivated.
         Public Property CurrentTool As ITool
@@ -205,6 +267,7 @@ Namespace ESRI.ArcGIS.Controls
             End Get
             Set(value As ITool)
                 If mCurrentTool IsNot Nothing AndAlso mCurrentTool IsNot value Then mCurrentTool.Deactivate()
+                If mCurrentTool IsNot value Then Sketch.Clear()
                 mCurrentTool = value
             End Set
         End Property
@@ -405,12 +468,12 @@ Namespace ESRI.ArcGIS.Controls
 
         Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
             MyBase.OnMouseDown(e)
-            If CurrentTool IsNot Nothing Then CurrentTool.OnMouseDown(ToolButton(e.Button), ToolShift(), e.X, e.Y)
+            MapControlObject.Press(ToolButton(e.Button), ToolShift(), e.X, e.Y, e.Clicks)
         End Sub
 
         Protected Overrides Sub OnMouseUp(e As MouseEventArgs)
             MyBase.OnMouseUp(e)
-            If CurrentTool IsNot Nothing Then CurrentTool.OnMouseUp(ToolButton(e.Button), ToolShift(), e.X, e.Y)
+            MapControlObject.Release(ToolButton(e.Button), ToolShift(), e.X, e.Y)
         End Sub
 
         Protected Overrides Sub OnDoubleClick(e As EventArgs)
@@ -432,6 +495,7 @@ Namespace ESRI.ArcGIS.Controls
         Private Sub HandleMouseMove(sender As Object, e As MouseEventArgs)
             Dim button As Integer = ToolButton(e.Button)
             Dim shift As Integer = ToolShift()
+            MapControlObject.Move(e.X, e.Y)
             If CurrentTool IsNot Nothing Then CurrentTool.OnMouseMove(button, shift, e.X, e.Y)
             Dim p As IPoint = MapControlObject.ActiveView.ScreenDisplay.DisplayTransformation.ToMapPoint(e.X, e.Y)
             RaiseEvent OnMouseMove(Me, New IMapControlEvents2_OnMouseMoveEvent(button, shift, e.X, e.Y, p.X, p.Y))

@@ -12,14 +12,14 @@ Namespace Global.Galrono.Compass.Map.Arccommon
         End Sub
 
         ''' <summary>
-        ''' Deletes the graphics whose name is the tag from the control's map.
+        ''' Deletes the graphics tagged with the tag from the control's map.
         ''' </summary>
         Public Shared Sub DeleteGraphics(ByVal tag As String, ByVal mapControl As IMapControl2)
             DeleteGraphics(tag, mapControl.ActiveView)
         End Sub
 
         ''' <summary>
-        ''' Deletes the elements of the view's graphics container whose name is the tag, then
+        ''' Deletes the elements of the view's graphics container tagged with the tag, then
         ''' redraws the graphics. Other graphics are kept.
         ''' </summary>
         Public Shared Sub DeleteGraphics(ByVal tag As String, ByVal activeView As IActiveView)
@@ -30,7 +30,7 @@ Namespace Global.Galrono.Compass.Map.Arccommon
             elements.Reset()
             Dim element As IElement = elements.Next()
             Do While element IsNot Nothing
-                If TypeOf element Is IElementProperties AndAlso CType(element, IElementProperties).Name = tag Then
+                If IsTagged(element, tag) Then
                     tagged.Add(element)
                 End If
                 element = elements.Next()
@@ -44,6 +44,16 @@ Namespace Global.Galrono.Compass.Map.Arccommon
                 activeView.PartialRefresh(esriViewDrawPhase.esriViewGraphics, Nothing, Nothing)
             End If
         End Sub
+
+        ''' <summary>
+        ''' True when the element's name begins with the tag: a tag names a group, so
+        ''' "SpatialReferenceGraphics" holds "SpatialReferenceGraphicsDigitised" and "...Bounds".
+        ''' </summary>
+        Public Shared Function IsTagged(ByVal element As IElement, ByVal tag As String) As Boolean
+            If Not TypeOf element Is IElementProperties Then Return False
+            Dim name As String = CType(element, IElementProperties).Name
+            Return name IsNot Nothing AndAlso name.StartsWith(tag, StringComparison.Ordinal)
+        End Function
 
         ''' <summary>
         ''' The symbol selected features are drawn with: a simple fill of the colour.
