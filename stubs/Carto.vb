@@ -347,6 +347,7 @@ Namespace ESRI.ArcGIS.Carto
             End Get
             Set(value As ISpatialReference)
                 mSpatialReference = value
+                mFullExtent = Nothing
                 RaiseEvent SpatialReferenceChanged()
             End Set
         End Property
@@ -361,14 +362,18 @@ Namespace ESRI.ArcGIS.Carto
             End Set
         End Property
 
-        ' The union of the extents of the layers that are geodatasets (else the visible extent),
-        ' kept until the layers change, so changes made to it stay.
+        ' The union of the extents of the layers that are geodatasets, in the map's reference (else
+        ' the visible extent), kept until the layers or the reference change, so changes made to it stay.
         Public Property FullExtent As IEnvelope Implements IActiveView.FullExtent
             Get
                 If mFullExtent Is Nothing Then
                     Dim union As New Envelope
                     For Each item As ILayer In Layers
-                        If TypeOf item Is IGeoDataset Then union.Union(CType(item, IGeoDataset).Extent)
+                        If TypeOf item Is IGeoDataset Then
+                            Dim part As IEnvelope = CType(item, IGeoDataset).Extent
+                            part.Project(mSpatialReference)
+                            union.Union(part)
+                        End If
                     Next
                     If union.IsEmpty Then union.Union(mExtent)
                     mFullExtent = union

@@ -13,7 +13,12 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Conversion
         End Sub
 
         Public Shared Function ToExtents(ByVal envelope As IEnvelope, ByVal mapControl As IMapControl2, ByVal inWGS84 As Boolean) As Extent
-            CheckUnprojected(mapControl, inWGS84)
+            ' A copy, so the caller's envelope is not projected.
+            envelope = envelope.Envelope
+            envelope.SpatialReference = mapControl.SpatialReference
+            If inWGS84 Then
+                envelope.Project(Wgs84())
+            End If
 
             Dim extents As New Extent()
             extents.MinX = envelope.XMin
@@ -24,21 +29,23 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Conversion
         End Function
 
         Public Shared Function ToEnvelope(ByVal extents As Extent, ByVal mapControl As IMapControl2, ByVal inWGS84 As Boolean) As IEnvelope
-            CheckUnprojected(mapControl, inWGS84)
-
             Dim envelope As IEnvelope = New Envelope
             envelope.PutCoords(extents.MinX, extents.MinY, extents.MaxX, extents.MaxY)
+            If inWGS84 Then
+                envelope.SpatialReference = Wgs84()
+                envelope.Project(mapControl.SpatialReference)
+            End If
             envelope.SpatialReference = mapControl.SpatialReference
             Return envelope
         End Function
 
         ''' <summary>
-        ''' WGS 84 extents of a projected map need projecting, which is not done yet.
+        ''' WGS 84, which the extents are in when inWGS84 is set. A map of unknown system takes them
+        ''' as they are.
         ''' </summary>
-        Private Shared Sub CheckUnprojected(ByVal mapControl As IMapControl2, ByVal inWGS84 As Boolean)
-            If inWGS84 AndAlso TypeOf mapControl.SpatialReference Is IProjectedCoordinateSystem Then
-                Throw New NotImplementedException("issue 8")
-            End If
-        End Sub
+        Private Shared Function Wgs84() As ISpatialReference
+            Dim factory As ISpatialReferenceFactory = New SpatialReferenceEnvironment
+            Return factory.CreateGeographicCoordinateSystem(esriSRGeoCSType.esriSRGeoCS_WGS1984)
+        End Function
     End Class
 End Namespace

@@ -646,7 +646,7 @@ Partial Public Class MapControl : Inherits Map.MapControl
       End If
 
       activeView.Extent = geoDataSet.Extent
-      activeView.FullExtent.Expand(activeView.Extent.Width / 10, activeView.Extent.Height / 10, True)
+      activeView.FullExtent.Expand(activeView.Extent.Width / 10, activeView.Extent.Height / 10, False)
       activeView.Extent = activeView.FullExtent
       activeView.Refresh()
     End If
