@@ -1,6 +1,7 @@
 ' Stand-in for ArcObjects (ArcGIS Engine) ESRI.ArcGIS.Controls: a small working substitute
 ' with only the members the plug-in calls. It is not the engine.
 Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.Display
 Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Geometry
 Imports ESRI.ArcGIS.SystemUI
@@ -178,8 +179,11 @@ Namespace ESRI.ArcGIS.Controls
             Throw New NotImplementedException("issue 7")
         End Sub
 
+        ' Starts a pan at the press that called it; the control's following mouse moves drag the
+        ' view with the mouse and the release ends it (it does not block until the release).
         Public Sub Pan() Implements IMapControl2.Pan
-            Throw New NotImplementedException("issue 4")
+            PanStart = PressPoint
+            PanExtent = mMap.Extent
         End Sub
 
         Public Sub Refresh() Implements IMapControl2.Refresh
@@ -241,6 +245,24 @@ Namespace ESRI.ArcGIS.Controls
 
         Public Sub LoadMxFile(fileName As String)
             Throw New NotImplementedException("issue 10")
+        End Sub
+
+        ' Where the last press was (pixels), and the press and view a pan started from.
+        Friend Property PressPoint As System.Drawing.Point
+        Private PanStart As System.Drawing.Point?
+        Private PanExtent As IEnvelope
+
+        ' Moves the view by the drag from the pan's start to (x, y); ends the pan when asked.
+        Friend Sub PanTo(x As Integer, y As Integer, finish As Boolean)
+            If Not PanStart.HasValue Then Return
+            Dim transformation As IDisplayTransformation = mMap.ScreenDisplay.DisplayTransformation
+            Dim from As IPoint = transformation.ToMapPoint(PanStart.Value.X, PanStart.Value.Y)
+            Dim [to] As IPoint = transformation.ToMapPoint(x, y)
+            Dim view As IEnvelope = PanExtent.Envelope
+            view.PutCoords(view.XMin + from.X - [to].X, view.YMin + from.Y - [to].Y, view.XMax + from.X - [to].X, view.YMax + from.Y - [to].Y)
+            mMap.Extent = view
+            mMap.Refresh()
+            If finish Then PanStart = Nothing
         End Sub
     End Class
 
@@ -326,6 +348,7 @@ Namespace ESRI.ArcGIS.Controls
             End Get
             Set(value As ITool)
                 MapControlObject.CurrentTool = value
+                ShowToolCursor()
             End Set
         End Property
 
@@ -403,14 +426,30 @@ Namespace ESRI.ArcGIS.Controls
             MyBase.OnResize(e)
         End Sub
 
+        ' The map shows the current tool's cursor (a handle); a tool whose cursor fails shows the
+        ' default one, as when the engine's call to it fails.
+        Private Sub ShowToolCursor()
+            If CurrentTool Is Nothing Then Return
+            Try
+                Dim handle As Integer = CurrentTool.Cursor
+                If handle <> 0 AndAlso Cursor.Handle.ToInt32() <> handle Then Cursor = New Cursor(New IntPtr(handle))
+            Catch ex As NullReferenceException
+                Cursor = Cursors.Default
+            End Try
+        End Sub
+
         Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
             MyBase.OnMouseDown(e)
+            MapControlObject.PressPoint = e.Location
             If CurrentTool IsNot Nothing Then CurrentTool.OnMouseDown(ToolButton(e.Button), ToolShift(), e.X, e.Y)
+            ShowToolCursor()
         End Sub
 
         Protected Overrides Sub OnMouseUp(e As MouseEventArgs)
             MyBase.OnMouseUp(e)
+            MapControlObject.PanTo(e.X, e.Y, True)
             If CurrentTool IsNot Nothing Then CurrentTool.OnMouseUp(ToolButton(e.Button), ToolShift(), e.X, e.Y)
+            ShowToolCursor()
         End Sub
 
         Protected Overrides Sub OnDoubleClick(e As EventArgs)
@@ -421,18 +460,22 @@ Namespace ESRI.ArcGIS.Controls
         Protected Overrides Sub OnKeyDown(e As KeyEventArgs)
             MyBase.OnKeyDown(e)
             If CurrentTool IsNot Nothing Then CurrentTool.OnKeyDown(e.KeyValue, ToolShift())
+            ShowToolCursor()
         End Sub
 
         Protected Overrides Sub OnKeyUp(e As KeyEventArgs)
             MyBase.OnKeyUp(e)
             If CurrentTool IsNot Nothing Then CurrentTool.OnKeyUp(e.KeyValue, ToolShift())
+            ShowToolCursor()
         End Sub
 
         ' The tool sees the move first; then OnMouseMove reports the point in map units.
         Private Sub HandleMouseMove(sender As Object, e As MouseEventArgs)
             Dim button As Integer = ToolButton(e.Button)
             Dim shift As Integer = ToolShift()
+            MapControlObject.PanTo(e.X, e.Y, False)
             If CurrentTool IsNot Nothing Then CurrentTool.OnMouseMove(button, shift, e.X, e.Y)
+            ShowToolCursor()
             Dim p As IPoint = MapControlObject.ActiveView.ScreenDisplay.DisplayTransformation.ToMapPoint(e.X, e.Y)
             RaiseEvent OnMouseMove(Me, New IMapControlEvents2_OnMouseMoveEvent(button, shift, e.X, e.Y, p.X, p.Y))
         End Sub

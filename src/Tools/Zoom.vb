@@ -44,7 +44,7 @@ Namespace Tools
         Protected AssmemblyName As String
 
         ''' <summary>
-        ''' The map control the tool works on, set by the tools in OnCreate.
+        ''' The map control the tool works on, taken from the hook in OnCreate.
         ''' </summary>
         Protected Property MapControl As IMapControl2
 
@@ -201,6 +201,7 @@ Namespace Tools
             ' never starts mid-gesture.
             If Not hook Is Nothing Then
                 HookHelper.Hook = hook
+                MapControl = TryCast(hook, IMapControl2)
             End If
             IsMouseDown = False
         End Sub

@@ -29,6 +29,14 @@ Namespace Tools
                 IsMouseDown = True
             Else
                 Dim newExtent As IEnvelope
+                If MapFeedBack IsNot Nothing Then
+                    newExtent = MapFeedBack.Stop
+                    ' Test for user double clicking on map or just with points that coincide exactly
+                    ' Such as a marker in geocoder search: such a box zooms as a click does.
+                    If (newExtent.Width = 0 Or newExtent.Height = 0) Then
+                        MapFeedBack = Nothing
+                    End If
+                End If
                 ' First click point on screen just set IsMouseDown through code above
                 ' This is the second click, if MapFeedback is not set we just zoom on point
                 If MapFeedBack Is Nothing Then ' created in Mouse move as first trigger
@@ -37,13 +45,6 @@ Namespace Tools
                     ' is centred on the first click.
                     newExtent.Expand(0.5, 0.5, True)
                     newExtent.CenterAt(MapPoint)
-                Else
-                    newExtent = MapFeedBack.Stop
-                    ' Test for user double clicking on map or just with points that coincide exactly
-                    ' Such as a marker in geocoder search.
-                    If (newExtent.Width = 0 Or newExtent.Height = 0) Then
-                        MapFeedBack = Nothing
-                    End If
                 End If
 
                 ' Both fields are cleared so the next press starts a new gesture.

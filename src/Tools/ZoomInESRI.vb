@@ -48,23 +48,24 @@ Namespace Tools
             Dim av As IActiveView = MapControl.ActiveView
 
             Dim newExtent As IEnvelope
+            If MapFeedBack IsNot Nothing Then
+                ' Stop ends the rubber band and returns the dragged box in map units.
+                newExtent = MapFeedBack.Stop()
+
+                ' Test for user double clicking on map or just with points that coincide exactly
+                ' Such as a marker in geocoder search: such a box zooms as a click does.
+                If (newExtent.Width = 0 Or newExtent.Height = 0) Then
+                    MapFeedBack = Nothing
+                    IsMouseDown = False
+                End If
+
+            End If
             If MapFeedBack Is Nothing Then
                 newExtent = av.Extent
                 ' For example a 1000 by 800 extent becomes 500 by 400, centred on the pressed
                 ' point.
                 newExtent.Expand(0.5, 0.5, True)
                 newExtent.CenterAt(MapPoint)
-            Else
-                ' Stop ends the rubber band and returns the dragged box in map units.
-                newExtent = MapFeedBack.Stop()
-
-                ' Test for user double clicking on map or just with points that coincide exactly
-                ' Such as a marker in geocoder search.
-                If (newExtent.Width = 0 Or newExtent.Height = 0) Then
-                    MapFeedBack = Nothing
-                    IsMouseDown = False
-                End If
-
             End If
 
             av.Extent = newExtent

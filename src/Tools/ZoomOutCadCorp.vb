@@ -32,6 +32,14 @@ Namespace Tools
                 ' First click point on screen just set IsMouseDown through code above
                 ' This is the second click, if MapFeedback is not set we just zoom on point
                 Dim newExtent As IEnvelope
+                If MapFeedBack IsNot Nothing Then
+                    newExtent = MapFeedBack.Stop
+                    ' Test for user double clicking on map or just with points that coincide exactly
+                    ' Such as a marker in geocoder search: such a box zooms as a click does.
+                    If (newExtent.Width = 0 Or newExtent.Height = 0) Then
+                        MapFeedBack = Nothing
+                    End If
+                End If
                 If MapFeedBack Is Nothing Then
                     newExtent = av.Extent
                     ' For example a 1000 by 800 view becomes 2000 by 1600, centred on the first
@@ -39,7 +47,6 @@ Namespace Tools
                     newExtent.Expand(2, 2, True)
                     newExtent.CenterAt(MapPoint)
                 Else
-                    newExtent = MapFeedBack.Stop
                     ' These sizes come from the dragged box, read before PutCoords overwrites it
                     ' with the new extent.
                     Dim ViewWidthInWidthOfNewEnvelope As Double = av.Extent.Width * (av.Extent.Width / newExtent.Width)
@@ -49,12 +56,6 @@ Namespace Tools
                     ' Example: view X 0 to 1000 and box X 400 to 650 give a ratio of 4 and a new X
                     ' range of -1600 to 2400, putting the old view where the box was.
                     newExtent.PutCoords(av.Extent.XMin - (newExtent.XMin - av.Extent.XMin) * (av.Extent.Width / newExtent.Width), av.Extent.YMin - (newExtent.YMin - av.Extent.YMin) * (av.Extent.Height / newExtent.Height), av.Extent.XMin - (newExtent.XMin - av.Extent.XMin) * (av.Extent.Width / newExtent.Width) + ViewWidthInWidthOfNewEnvelope, av.Extent.YMin - (newExtent.YMin - av.Extent.YMin) * (av.Extent.Height / newExtent.Height) + ViewHeightInHeightOfNewEnvelope)
-
-                    ' Test for user double clicking on map or just with points that coincide exactly
-                    ' Such as a marker in geocoder search.
-                    If (newExtent.Width = 0 Or newExtent.Height = 0) Then
-                        MapFeedBack = Nothing
-                    End If
                 End If
 
                 ' Both fields are cleared so the next press starts a new gesture.
