@@ -1,13 +1,28 @@
+Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Controls
 Imports ESRI.ArcGIS.Geometry
 
 Partial Public Class AxControlMapMethods
 
     ''' <summary>
-    ''' The extent that shows everything the identify tool has drawn or selected on the map.
+    ''' The extent that shows everything the identify tool has drawn or selected on the map: the
+    ''' visible extent, grown to take in the graphics of the map's graphics layers (where
+    ''' SelectSites draws the hit shape).
     ''' </summary>
     Public Shared Function GetMaximumExtent(ByVal mapControl As IMapControl2) As IEnvelope
-        Throw New NotImplementedException("issue 7")
+        Dim extent As IEnvelope = mapControl.Extent
+        For index As Integer = 0 To mapControl.LayerCount - 1
+            Dim container As IGraphicsContainer = TryCast(mapControl.Layer(index), IGraphicsContainer)
+            If container Is Nothing OrElse Not TypeOf container Is IGraphicsLayer Then Continue For
+            Dim elements As IEnumElement = container.Elements
+            elements.Reset()
+            Dim element As IElement = elements.Next
+            While element IsNot Nothing
+                If element.Geometry IsNot Nothing Then extent.Union(element.Geometry.Envelope)
+                element = elements.Next
+            End While
+        Next
+        Return extent
     End Function
 
 End Class

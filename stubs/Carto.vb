@@ -30,6 +30,7 @@ Namespace ESRI.ArcGIS.Carto
         Inherits ILayer
         Property FeatureClass As IFeatureClass
         Property Selectable As Boolean
+        Function Search(filter As IQueryFilter, recycling As Boolean) As IFeatureCursor
     End Interface
 
     Public Interface IRasterLayer
@@ -53,6 +54,7 @@ Namespace ESRI.ArcGIS.Carto
         Property SelectionSymbol As ISymbol
         Property SetSelectionSymbol As Boolean
         Sub Clear()
+        Sub SelectFeatures(filter As IQueryFilter, method As esriSelectionResultEnum, justOne As Boolean)
     End Interface
 
     Public Interface IEnumLayer

@@ -174,8 +174,44 @@ Namespace ESRI.ArcGIS.Controls
             mMap.ClearLayers()
         End Sub
 
+        ' Draws the shape on the shown map flashCount times, interval milliseconds on and off;
+        ' the symbol is ignored (a yellow fill). A map not on screen shows nothing.
         Public Sub FlashShape(shape As IGeometry, flashCount As Integer, interval As Integer, symbol As Object) Implements IMapControl2.FlashShape
-            Throw New NotImplementedException("issue 7")
+            If shape Is Nothing OrElse shape.IsEmpty OrElse Host Is Nothing OrElse Not Host.IsHandleCreated OrElse Not Host.Visible Then Return
+            Dim corners As New List(Of IPoint)
+            If TypeOf shape Is IEnvelope Then
+                Dim box As IEnvelope = CType(shape, IEnvelope)
+                corners.AddRange({box.LowerLeft, box.UpperLeft, box.UpperRight, box.LowerRight})
+            ElseIf TypeOf shape Is IPointCollection Then
+                Dim points As IPointCollection = CType(shape, IPointCollection)
+                For i As Integer = 0 To points.PointCount - 1
+                    corners.Add(points.Point(i))
+                Next
+            Else
+                corners.Add(CType(shape, IPoint))
+            End If
+            Dim pixels As New List(Of System.Drawing.Point)
+            For Each corner As IPoint In corners
+                Dim x, y As Integer
+                mMap.Transformation.FromMapPoint(corner, x, y)
+                pixels.Add(New System.Drawing.Point(x, y))
+            Next
+            For i As Integer = 1 To flashCount
+                Using g As Graphics = Host.CreateGraphics()
+                    If TypeOf shape Is IPolyline Then
+                        Using pen As New Pen(Color.Yellow, 3)
+                            g.DrawLines(pen, pixels.ToArray())
+                        End Using
+                    ElseIf pixels.Count = 1 Then
+                        g.FillRectangle(Brushes.Yellow, pixels(0).X - 4, pixels(0).Y - 4, 8, 8)
+                    Else
+                        g.FillPolygon(Brushes.Yellow, pixels.ToArray())
+                    End If
+                End Using
+                Threading.Thread.Sleep(interval)
+                Host.Refresh()
+                Threading.Thread.Sleep(interval)
+            Next
         End Sub
 
         Public Sub Pan() Implements IMapControl2.Pan

@@ -92,6 +92,13 @@ Namespace ESRI.ArcGIS.Display
             p.SpatialReference = bounds.SpatialReference
             Return p
         End Function
+
+        ' The device pixel of a map point (the inverse of ToMapPoint, rounded).
+        Public Sub FromMapPoint(p As IPoint, ByRef x As Integer, ByRef y As Integer)
+            Dim bounds As IEnvelope = VisibleExtent()
+            x = CInt(Math.Round((p.X - bounds.XMin) * Math.Max(DeviceWidth, 1) / bounds.Width))
+            y = CInt(Math.Round((bounds.YMax - p.Y) * Math.Max(DeviceHeight, 1) / bounds.Height))
+        End Sub
     End Class
 
     Public Class ScreenDisplay

@@ -87,6 +87,7 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Interface IFeatureClass
         ReadOnly Property FeatureType As esriFeatureType
         ReadOnly Property ShapeType As esriGeometryType
+        Function Search(filter As IQueryFilter, recycling As Boolean) As IFeatureCursor
     End Interface
 
     Public Interface IFeatureClassName

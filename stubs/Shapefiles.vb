@@ -82,6 +82,16 @@ Namespace ESRI.ArcGIS.Geodatabase
                 Return box
             End Get
         End Property
+
+        ' The features the filter lets through, in file order.
+        Public Function Search(filter As IQueryFilter, recycling As Boolean) As IFeatureCursor Implements IFeatureClass.Search
+            Dim reference As ISpatialReference = SpatialReference
+            Dim found As New List(Of IFeature)
+            For i As Integer = 0 To Features.Length - 1
+                If SpatialFilterClass.Passes(filter, Features(i).Geometry) Then found.Add(New ShapefileFeature(i, Features(i), reference))
+            Next
+            Return New FeatureCursor(found)
+        End Function
     End Class
 
     ''' <summary>
@@ -144,7 +154,7 @@ Namespace ESRI.ArcGIS.Carto
     ''' A layer drawing one feature class, with its selection.
     ''' </summary>
     Public Class FeatureLayer
-        Implements IFeatureLayer, IGeoDataset, IFeatureSelection
+        Implements IFeatureLayer, IGeoDataset, IFeatureSelection, IFeatureLayerDefinition
 
         Private mName As String
 
@@ -188,6 +198,38 @@ Namespace ESRI.ArcGIS.Carto
         Public Sub Clear() Implements IFeatureSelection.Clear
             Selection.IDs.Clear()
         End Sub
+
+        ' A selection layer (see CreateSelectionLayer) holds only these features; Nothing: all.
+        Private DefinitionIDs As List(Of Integer)
+
+        Public Function Search(filter As IQueryFilter, recycling As Boolean) As IFeatureCursor Implements IFeatureLayer.Search
+            Dim found As New List(Of IFeature)
+            Dim cursor As IFeatureCursor = FeatureClass.Search(filter, recycling)
+            Dim feature As IFeature = cursor.NextFeature()
+            While feature IsNot Nothing
+                If DefinitionIDs Is Nothing OrElse DefinitionIDs.Contains(feature.OID) Then found.Add(feature)
+                feature = cursor.NextFeature()
+            End While
+            Return New FeatureCursor(found)
+        End Function
+
+        ' The layer's features that the filter lets through become the selection (only "new" is known).
+        Public Sub SelectFeatures(filter As IQueryFilter, method As esriSelectionResultEnum, justOne As Boolean) Implements IFeatureSelection.SelectFeatures
+            Clear()
+            Dim cursor As IFeatureCursor = Search(filter, False)
+            Dim feature As IFeature = cursor.NextFeature()
+            While feature IsNot Nothing
+                Selection.IDs.Add(feature.OID)
+                If justOne Then Exit While
+                feature = cursor.NextFeature()
+            End While
+        End Sub
+
+        Public Function CreateSelectionLayer(layerName As String, useCurrentSelection As Boolean, joinTableNames As String, expression As String) As IFeatureLayer Implements IFeatureLayerDefinition.CreateSelectionLayer
+            Dim layer As New FeatureLayer With {.FeatureClass = FeatureClass, .Name = layerName}
+            If useCurrentSelection Then layer.DefinitionIDs = New List(Of Integer)(Selection.IDs)
+            Return layer
+        End Function
     End Class
 
 End Namespace

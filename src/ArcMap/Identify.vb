@@ -18,8 +18,12 @@ Namespace Global.Galrono.Compass.Map.ArcMap.Tools
             Me.MapControl = DirectCast(hook, ESRI.ArcGIS.Controls.IMapControl2)
         End Sub
 
+        ''' <summary>
+        ''' Shows the features under the click in the information form.
+        ''' </summary>
         Public Overrides Sub OnMouseDown(ByVal button As Integer, ByVal shift As Integer, ByVal x As Integer, ByVal y As Integer)
-            Throw New NotImplementedException("issue 7")
+            Dim identify As New Global.Galrono.Compass.Map.ArcEngine.Tools.Attribute.Identify(Me.MapControl)
+            identify.IdentifyFeatures(x, y)
         End Sub
 
     End Class

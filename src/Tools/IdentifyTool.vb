@@ -51,6 +51,7 @@ Friend NotInheritable Class IdentifyTool
             Me.MapControl = DirectCast(hook, ESRI.ArcGIS.Controls.IMapControl2)
             ' Created once here. OnMouseDown creates it again if it is still Nothing.
             AttributeIdentify = New Attribute.Identify(Me.MapControl)
+            AddHandler Attribute.SelectSites.FlashShape, AddressOf FlashShape
         Catch ex As Exception
             Throw ex
         End Try

@@ -1,4 +1,5 @@
 Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.Geodatabase
 
 Namespace Tools.Attribute
     ''' <summary>
@@ -36,12 +37,34 @@ Namespace Tools.Attribute
             Me.MapControl = mapControl
         End Sub
 
+        ''' <summary>
+        ''' Selects, in every feature layer of the map (hidden ones too), the features the envelope
+        ''' meets, and returns for each layer with a hit a selection layer of the same name holding
+        ''' those features; PreserveToolList holds the map's visible feature layers.
+        ''' </summary>
         Public Function SelectAttributes(ByVal envelope As ESRI.ArcGIS.Geometry.IEnvelope) As AttributeLayers
-            Throw New NotImplementedException("issue 7")
+            Dim found As New AttributeLayers
+            Dim mapLayers As AttributeLayers = SelectSites.GetEsriLayers(Me.MapControl)
+            Dim filter As ISpatialFilter = New SpatialFilterClass
+            filter.Geometry = envelope
+            filter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
+
+            found.PreserveToolList.AddRange(mapLayers.PreserveToolList)
+            For Each layer As ILayer In mapLayers
+                Dim selection As IFeatureSelection = TryCast(layer, IFeatureSelection)
+                If selection Is Nothing Then Continue For
+                selection.SelectFeatures(filter, esriSelectionResultEnum.esriSelectionResultNew, False)
+                If selection.SelectionSet.Count > 0 Then
+                    found.Add(DirectCast(layer, IFeatureLayerDefinition).CreateSelectionLayer(layer.Name, True, Nothing, Nothing))
+                End If
+            Next
+            Me.MapControl.ActiveView.PartialRefresh(esriViewDrawPhase.esriViewGeoSelection, Nothing, Nothing)
+            Return found
         End Function
 
         Public Sub ClearSelected()
-            Throw New NotImplementedException("issue 7")
+            Me.MapControl.Map.ClearSelection()
+            Me.MapControl.ActiveView.PartialRefresh(esriViewDrawPhase.esriViewGeoSelection, Nothing, Nothing)
         End Sub
     End Class
 
