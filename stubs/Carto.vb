@@ -337,8 +337,26 @@ Namespace ESRI.ArcGIS.Carto
             Next
         End Sub
 
+        ' A new selection: in each selectable, visible feature layer over a shapefile, the features
+        ' the shape meets (with esriSpatialRelEnvelopeIntersects, whose box it meets); justOne
+        ' stops at the first.
         Public Sub SelectByShape(shape As IGeometry, env As ISelectionEnvironment, justOne As Boolean) Implements IMap.SelectByShape
-            Throw New NotImplementedException("issue 6")
+            ClearSelection()
+            Dim area As NetTopologySuite.Geometries.Geometry = ToNts(shape)
+            For Each selection As IFeatureSelection In SelectionLayers(Layers)
+                Dim layer As FeatureLayer = TryCast(selection, FeatureLayer)
+                If layer Is Nothing OrElse Not layer.Selectable OrElse Not layer.Visible OrElse Not TypeOf layer.FeatureClass Is ShapefileFeatureClass Then Continue For
+                Dim features = CType(layer.FeatureClass, ShapefileFeatureClass).Features
+                For i As Integer = 0 To features.Length - 1
+                    Dim target As NetTopologySuite.Geometries.Geometry = features(i).Geometry
+                    If target Is Nothing OrElse target.IsEmpty Then Continue For
+                    If env.AreaSelectionMethod = esriSpatialRelEnum.esriSpatialRelEnvelopeIntersects Then target = target.Envelope
+                    If area.Intersects(target) Then
+                        layer.Selection.IDs.Add(i)
+                        If justOne Then Return
+                    End If
+                Next
+            Next
         End Sub
 
         Public Property SpatialReference As ISpatialReference Implements IMap.SpatialReference

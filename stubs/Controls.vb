@@ -194,9 +194,36 @@ Namespace ESRI.ArcGIS.Controls
             Throw New NotImplementedException("issue 5")
         End Function
 
+        ' Minimal rectangle tracking (issue 5 owns tracking): the box from the press to where the
+        ' mouse is now, in map units; a click gives a box of no size.
         Public Function TrackRectangle() As IEnvelope Implements IMapControl2.TrackRectangle
-            Throw New NotImplementedException("issue 5")
+            Dim box As New Envelope With {.SpatialReference = mMap.SpatialReference}
+            If GesturePress IsNot Nothing Then box.PutCoords(GesturePress.X, GesturePress.Y, GestureEnd.X, GestureEnd.Y)
+            GestureTracked = True
+            Return box
         End Function
+
+        Private GesturePress, GestureEnd As IPoint
+        Private GesturePixel As System.Drawing.Point
+        Private GestureTracked As Boolean
+
+        ' Records a press (stage 0), a move (1) or a release (2). A tool's OnMouseDown cannot wait
+        ' for the release here, so when it tracked a box and the mouse is released away from the
+        ' press, the press is handed to it again and TrackRectangle gives the whole box.
+        Friend Sub TrackGesture(stage As Integer, button As Integer, shift As Integer, x As Integer, y As Integer)
+            Dim p As IPoint = mMap.ScreenDisplay.DisplayTransformation.ToMapPoint(x, y)
+            If stage = 0 Then
+                GesturePress = p
+                GesturePixel = New System.Drawing.Point(x, y)
+                GestureTracked = False
+            End If
+            If GesturePress IsNot Nothing Then GestureEnd = p
+            If stage = 2 Then
+                If GestureTracked AndAlso GesturePress IsNot Nothing AndAlso CurrentTool IsNot Nothing AndAlso
+                   (x <> GesturePixel.X OrElse y <> GesturePixel.Y) Then CurrentTool.OnMouseDown(button, shift, GesturePixel.X, GesturePixel.Y)
+                GesturePress = Nothing
+            End If
+        End Sub
 
         ' The tool that receives mouse and key input; the one it replaces is deactivated.
         Public Property CurrentTool As ITool
@@ -405,11 +432,13 @@ Namespace ESRI.ArcGIS.Controls
 
         Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
             MyBase.OnMouseDown(e)
+            MapControlObject.TrackGesture(0, ToolButton(e.Button), ToolShift(), e.X, e.Y)
             If CurrentTool IsNot Nothing Then CurrentTool.OnMouseDown(ToolButton(e.Button), ToolShift(), e.X, e.Y)
         End Sub
 
         Protected Overrides Sub OnMouseUp(e As MouseEventArgs)
             MyBase.OnMouseUp(e)
+            MapControlObject.TrackGesture(2, ToolButton(e.Button), ToolShift(), e.X, e.Y)
             If CurrentTool IsNot Nothing Then CurrentTool.OnMouseUp(ToolButton(e.Button), ToolShift(), e.X, e.Y)
         End Sub
 
@@ -432,6 +461,7 @@ Namespace ESRI.ArcGIS.Controls
         Private Sub HandleMouseMove(sender As Object, e As MouseEventArgs)
             Dim button As Integer = ToolButton(e.Button)
             Dim shift As Integer = ToolShift()
+            MapControlObject.TrackGesture(1, button, shift, e.X, e.Y)
             If CurrentTool IsNot Nothing Then CurrentTool.OnMouseMove(button, shift, e.X, e.Y)
             Dim p As IPoint = MapControlObject.ActiveView.ScreenDisplay.DisplayTransformation.ToMapPoint(e.X, e.Y)
             RaiseEvent OnMouseMove(Me, New IMapControlEvents2_OnMouseMoveEvent(button, shift, e.X, e.Y, p.X, p.Y))

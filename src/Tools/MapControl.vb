@@ -568,10 +568,9 @@ Partial Public Class MapControl : Inherits Map.MapControl
         Dim featureClass As IFeatureClass = featureLayer.FeatureClass
 
         With Me.ArcMapControl
-          ' The loop walks from the bottom up, so toMove ends at the smallest index whose shape
-          ' type is less than or equal to the top layer's. With layers [polyline(3), point(1),
-          ' polygon(4), raster], c=1 is the last match and the polyline moves below the point
-          ' layer. If nothing matches, toMove stays 0 and MoveLayer leaves the layer on top.
+          ' The loop walks from the bottom up and stops at the first feature layer whose shape
+          ' type is less than or equal to the top layer's, so the layer moves just below it. If
+          ' nothing matches, toMove stays 0 and MoveLayer leaves the layer on top.
           For c As Integer = (.LayerCount - 1) To 1 Step -1
             Dim nextLayer As ILayer = .Map.Layer(c)
             If TypeOf nextLayer Is IFeatureLayer Then
@@ -579,6 +578,7 @@ Partial Public Class MapControl : Inherits Map.MapControl
               Dim nextFeatureClass As IFeatureClass = nextFeatureLayer.FeatureClass
               If featureClass.ShapeType >= nextFeatureClass.ShapeType Then
                 toMove = c
+                Exit For
               End If
             End If
           Next
