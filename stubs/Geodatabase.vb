@@ -6,6 +6,7 @@ Imports ESRI.ArcGIS.Geometry
 Namespace ESRI.ArcGIS.Geodatabase
 
     Public Enum esriDatasetType
+        esriDTAny = 1
         esriDTFeatureDataset = 5
         esriDTFeatureClass = 6
         esriDTPlanarGraph = 7
@@ -45,6 +46,12 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Interface IWorkspace
         ReadOnly Property PathName As String
         ReadOnly Property Type As esriWorkspaceType
+        ReadOnly Property DatasetNames(datasetType As esriDatasetType) As IEnumDatasetName
+        ReadOnly Property Datasets(datasetType As esriDatasetType) As IEnumDataset
+    End Interface
+
+    Public Interface IWorkspace2
+        ReadOnly Property NameExists(datasetType As esriDatasetType, name As String) As Boolean
     End Interface
 
     Public Interface IWorkspaceName

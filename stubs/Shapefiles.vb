@@ -106,6 +106,19 @@ Namespace ESRI.ArcGIS.Geodatabase
             If Not name.EndsWith(".shp", StringComparison.OrdinalIgnoreCase) Then name &= ".shp"
             Return New ShapefileFeatureClass(IO.Path.Combine(PathName, name))
         End Function
+
+        ' Its datasets are those of the stand-in's shapefile folder workspace (stubs/Workspaces.vb).
+        Public ReadOnly Property DatasetNames(datasetType As esriDatasetType) As IEnumDatasetName Implements IWorkspace.DatasetNames
+            Get
+                Return New FolderWorkspace("Shapefiles", PathName, PathName, Type).DatasetNames(datasetType)
+            End Get
+        End Property
+
+        Public ReadOnly Property Datasets(datasetType As esriDatasetType) As IEnumDataset Implements IWorkspace.Datasets
+            Get
+                Return New FolderWorkspace("Shapefiles", PathName, PathName, Type).Datasets(datasetType)
+            End Get
+        End Property
     End Class
 
     ''' <summary>
