@@ -7,6 +7,7 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Enum esriDatasetType
         esriDTAny = 1
+        esriDTContainer = 3
         esriDTFeatureDataset = 5
         esriDTFeatureClass = 6
         esriDTPlanarGraph = 7

@@ -287,7 +287,7 @@ Namespace ESRI.ArcGIS.Geodatabase
     ''' Folder: PathName itself, the extracted copy of a personal geodatabase, or an ArcSDE database's folder.
     ''' </summary>
     Public Class FolderWorkspace
-        Implements IWorkspace, IWorkspace2, IFeatureWorkspace
+        Implements IWorkspace, IWorkspace2, IFeatureWorkspace, IDataset
 
         Private Shared ReadOnly RasterFiles As String() = {".tif", ".tiff", ".img", ".jpg", ".png", ".bmp"}
         Private Shared ReadOnly CadFiles As String() = {".dwg", ".dxf", ".dgn"}
@@ -303,6 +303,30 @@ Namespace ESRI.ArcGIS.Geodatabase
         Public ReadOnly Property Type As esriWorkspaceType Implements IWorkspace.Type
         Public ReadOnly Property Folder As String
         Public ReadOnly Property WorkspaceName As WorkspaceNameClass
+
+        Public ReadOnly Property FullName As IName Implements IDataset.FullName
+            Get
+                Return WorkspaceName
+            End Get
+        End Property
+
+        Public ReadOnly Property BrowseName As String Implements IDataset.BrowseName
+            Get
+                Return IO.Path.GetFileName(PathName)
+            End Get
+        End Property
+
+        Public ReadOnly Property DatasetType As esriDatasetType Implements IDataset.Type
+            Get
+                Return esriDatasetType.esriDTContainer
+            End Get
+        End Property
+
+        Public ReadOnly Property Workspace As IWorkspace Implements IDataset.Workspace
+            Get
+                Return Me
+            End Get
+        End Property
 
         Public ReadOnly Property DatasetNames(datasetType As esriDatasetType) As IEnumDatasetName Implements IWorkspace.DatasetNames
             Get
