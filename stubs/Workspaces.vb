@@ -1,19 +1,7 @@
 ' Stand-in for ArcObjects (ArcGIS Engine) workspaces: workspace factories, workspaces, dataset names
 ' and datasets. It is not the engine. No served package reads geodatabases, ArcSDE, coverages, TINs,
-' grids, RPF, VPF, CAD or SDC, so the stand-in recognises each by its files, in the plainest layout:
-' - a file geodatabase is a folder <db>.gdb: a feature class is a shapefile <fc>.shp, a feature dataset
-'   a subfolder of shapefiles, a raster dataset a raster file (.tif, .img), a raster catalog a subfolder
-'   <name>.rastercatalog of raster files;
-' - a personal geodatabase is a ZIP file <db>.mdb with that layout, extracted to a temporary folder
-'   when it is opened;
-' - an ArcSDE server is a folder on this machine, the environment variable ARCSDE_STANDIN_ROOT (default
-'   <temp folder>/arcsde); its database <DATABASE> is the folder <root>/<DATABASE>.gdb. A connection
-'   file (.sde) holds KEY=VALUE lines: SERVER, INSTANCE, DATABASE, USER, PASSWORD, VERSION; the server
-'   and instance are only recorded (no network);
-' - a coverage workspace holds an info folder beside coverage folders of .adf files; a TIN is a folder
-'   holding tdenv.adf, a grid a folder holding hdr.adf, an RPF raster an a.toc file (any *.toc); a VPF
-'   database is a folder holding dht, its coverages are its subfolders; CAD drawings are .dwg, .dxf or
-'   .dgn files, SDC data .sdc files (one feature class each, named for the file).
+' grids, RPF, VPF, CAD or SDC: each is recognised by its files in the plainest layout that README names
+' (a file geodatabase: a <db>.gdb folder of shapefiles; the ArcSDE server: the folder ARCSDE_STANDIN_ROOT).
 Imports System.IO
 Imports System.IO.Compression
 Imports ESRI.ArcGIS.DataSourcesFile
@@ -80,19 +68,13 @@ Namespace ESRI.ArcGIS.Geodatabase
         ''' <summary>From the shapefile's header; unknown (null) for other files.</summary>
         Public ReadOnly Property ShapeType As esriGeometryType Implements IFeatureClassName.ShapeType
             Get
-                If Not IsShapefile Then Return esriGeometryType.esriGeometryNull
-                Return New ShapefileFeatureClass(Path).ShapeType
-            End Get
-        End Property
-
-        Private ReadOnly Property IsShapefile As Boolean
-            Get
-                Return Path.EndsWith(".shp", StringComparison.OrdinalIgnoreCase)
+                If TypeOf Open() Is ShapefileFeatureClass Then Return CType(Open(), ShapefileFeatureClass).ShapeType
+                Return esriGeometryType.esriGeometryNull
             End Get
         End Property
 
         Public Overrides Function Open() As IDataset
-            If IsShapefile Then Return New DatasetFeatureClass(Me)
+            If Path.EndsWith(".shp", StringComparison.OrdinalIgnoreCase) Then Return New DatasetFeatureClass(Me)
             Return MyBase.Open()
         End Function
     End Class
@@ -240,51 +222,39 @@ Namespace ESRI.ArcGIS.Geodatabase
         End Property
     End Class
 
+    ' Enumerates dataset names (IEnumDatasetName) or datasets (IEnumDataset).
     Public Class EnumDatasetNameClass
-        Implements IEnumDatasetName
+        Implements IEnumDatasetName, IEnumDataset
 
-        Private ReadOnly Items As List(Of IDatasetName)
+        Private ReadOnly Items As List(Of Object)
         Private Position As Integer
 
-        Public Sub New(names As IEnumerable(Of DatasetNameClass))
-            Items = names.Cast(Of IDatasetName).ToList()
+        Public Sub New(items As IEnumerable)
+            Me.Items = items.Cast(Of Object)().ToList()
         End Sub
 
         Public Function [Next]() As IDatasetName Implements IEnumDatasetName.Next
+            Return NextItem()
+        End Function
+
+        Public Function NextDataset() As IDataset Implements IEnumDataset.Next
+            Return NextItem()
+        End Function
+
+        Private Function NextItem() As Object
             If Position >= Items.Count Then Return Nothing
             Position += 1
             Return Items(Position - 1)
         End Function
 
-        Public Sub Reset() Implements IEnumDatasetName.Reset
-            Position = 0
-        End Sub
-    End Class
-
-    Public Class EnumDatasetClass
-        Implements IEnumDataset
-
-        Private ReadOnly Items As List(Of IDataset)
-        Private Position As Integer
-
-        Public Sub New(datasets As IEnumerable(Of IDataset))
-            Items = datasets.ToList()
-        End Sub
-
-        Public Function [Next]() As IDataset Implements IEnumDataset.Next
-            If Position >= Items.Count Then Return Nothing
-            Position += 1
-            Return Items(Position - 1)
-        End Function
-
-        Public Sub Reset() Implements IEnumDataset.Reset
+        Public Sub Reset() Implements IEnumDatasetName.Reset, IEnumDataset.Reset
             Position = 0
         End Sub
     End Class
 
     ''' <summary>
-    ''' A workspace of one category (Category of its name), whose datasets are found by the files in
-    ''' Folder: PathName itself, the extracted copy of a personal geodatabase, or an ArcSDE database's folder.
+    ''' A workspace of one category, whose datasets are found by the files in Folder: PathName itself,
+    ''' a personal geodatabase's extracted copy, or an ArcSDE database's folder.
     ''' </summary>
     Public Class FolderWorkspace
         Implements IWorkspace, IWorkspace2, IFeatureWorkspace, IDataset
@@ -336,7 +306,7 @@ Namespace ESRI.ArcGIS.Geodatabase
 
         Public ReadOnly Property Datasets(datasetType As esriDatasetType) As IEnumDataset Implements IWorkspace.Datasets
             Get
-                Return New EnumDatasetClass(Names(datasetType).Select(Function(n) n.Open()))
+                Return New EnumDatasetNameClass(Names(datasetType).Select(Function(n) n.Open()))
             End Get
         End Property
 

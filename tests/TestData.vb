@@ -36,6 +36,31 @@ Friend Module TestData
         Return shp
     End Function
 
+    ' Writes a file, with its folders, holding the lines given (none: an empty marker file).
+    Friend Function MakeFile(ByVal file As String, ParamArray lines() As String) As String
+        Directory.CreateDirectory(Path.GetDirectoryName(file))
+        IO.File.WriteAllLines(file, lines)
+        Return file
+    End Function
+
+    ' A file geodatabase <name>.gdb: feature class pts, feature dataset network, raster elev, raster catalog scans.
+    Friend Function MakeGeodatabase(ByVal folder As String, ByVal name As String) As String
+        Dim gdb As String = Path.Combine(folder, name & ".gdb")
+        Directory.CreateDirectory(Path.Combine(gdb, "network"))
+        MakeShapefile(gdb, "pts", Wgs84Wkt, Dot(1, 1))
+        MakeShapefile(Path.Combine(gdb, "network"), "roads", Wgs84Wkt, Line(0, 0, 1, 1))
+        MakeFile(Path.Combine(gdb, "elev.tif"))
+        MakeFile(Path.Combine(gdb, "scans.rastercatalog", "a.tif"))
+        Return gdb
+    End Function
+
+    ' A personal geodatabase <name>.mdb: a ZIP file of a file geodatabase.
+    Friend Function MakePersonalGeodatabase(ByVal folder As String, ByVal name As String) As String
+        Dim mdb As String = Path.Combine(folder, name & ".mdb")
+        Compression.ZipFile.CreateFromDirectory(MakeGeodatabase(NewFolder(), name), mdb)
+        Return mdb
+    End Function
+
     Friend Function Box(ByVal xMin As Double, ByVal yMin As Double, ByVal xMax As Double, ByVal yMax As Double) As Geometry
         Return Shapes.ToGeometry(New Envelope(xMin, xMax, yMin, yMax))
     End Function

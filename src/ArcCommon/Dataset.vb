@@ -12,11 +12,12 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Dataset
         End Sub
 
         Public Shared Function GetDatasets(ByVal workspace As IWorkspace) As IEnumDatasetName
-            Throw New NotImplementedException("issue 9")
+            Return workspace.DatasetNames(esriDatasetType.esriDTAny)
         End Function
 
+        ''' <summary>Whether the workspace holds a dataset of the name and type, also inside its feature datasets.</summary>
         Public Shared Function DatasetExists(ByVal workspace As IWorkspace, ByVal name As String, ByVal datasetType As esriDatasetType) As Boolean
-            Throw New NotImplementedException("issue 9")
+            Return CType(workspace, IWorkspace2).NameExists(datasetType, name)
         End Function
     End Class
 

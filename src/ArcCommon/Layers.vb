@@ -23,7 +23,7 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Layers
     Public Class Directory
 
         Public Function GetDirectoryDatasets(ByVal directory As DirectoryInfo, ByVal factory As IWorkspaceFactory) As IEnumDatasetName
-            Throw New NotImplementedException("issue 9")
+            Return factory.OpenFromFile(directory.FullName, 0).DatasetNames(esriDatasetType.esriDTAny)
         End Function
     End Class
 

@@ -1,4 +1,7 @@
 Imports System.IO
+Imports ESRI.ArcGIS.DataSourcesFile
+Imports ESRI.ArcGIS.DataSourcesGDB
+Imports ESRI.ArcGIS.DataSourcesRaster
 Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Geodatabase
 Imports Galrono.Compass.BusinessLayer.Common.Connection
@@ -51,9 +54,9 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Workspace
             Return Exists(directory) AndAlso HoldsExtension(directory, ".sdc")
         End Function
 
-        ''' <summary>A folder holding .shp files.</summary>
+        ''' <summary>A folder holding .shp files, not a file geodatabase (the stand-in's hold shapefiles).</summary>
         Public Shared Function IsShapefileWorkspaceFactory(ByVal directory As DirectoryInfo) As Boolean
-            Return Exists(directory) AndAlso HoldsExtension(directory, ".shp")
+            Return Exists(directory) AndAlso HoldsExtension(directory, ".shp") AndAlso Not IsFileDatabaseWorkspaceFactory(directory)
         End Function
 
         ''' <summary>A folder holding CAD drawings (.dwg, .dxf, .dgn).</summary>
@@ -85,43 +88,43 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Workspace
 
         Public ReadOnly Property VPFFactory() As IWorkspaceFactory
             Get
-                Throw New NotImplementedException("issue 9")
+                Return New VpfWorkspaceFactoryClass
             End Get
         End Property
 
         Public ReadOnly Property TinWorkspaceFactory() As IWorkspaceFactory
             Get
-                Throw New NotImplementedException("issue 9")
+                Return New TinWorkspaceFactoryClass
             End Get
         End Property
 
         Public ReadOnly Property RasterWorkspaceFactory() As IWorkspaceFactory
             Get
-                Throw New NotImplementedException("issue 9")
+                Return New RasterWorkspaceFactoryClass
             End Get
         End Property
 
         Public ReadOnly Property ArcInfoWorkspaceFactory() As IWorkspaceFactory
             Get
-                Throw New NotImplementedException("issue 9")
+                Return New ArcInfoWorkspaceFactoryClass
             End Get
         End Property
 
         Public ReadOnly Property SDCFactory() As IWorkspaceFactory
             Get
-                Throw New NotImplementedException("issue 9")
+                Return New SDCWorkspaceFactoryClass
             End Get
         End Property
 
         Public ReadOnly Property ShapefileFactory() As IWorkspaceFactory
             Get
-                Throw New NotImplementedException("issue 9")
+                Return New ShapefileWorkspaceFactoryClass
             End Get
         End Property
 
         Public ReadOnly Property CadFactory() As IWorkspaceFactory
             Get
-                Throw New NotImplementedException("issue 9")
+                Return New CadWorkspaceFactoryClass
             End Get
         End Property
     End Class
@@ -137,8 +140,13 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Workspace
             Me.ConnectionFile = connectionFile
         End Sub
 
+        ''' <summary>The workspace, or Nothing when the connection cannot be opened.</summary>
         Public Function CreateWorkspace() As IWorkspace
-            Throw New NotImplementedException("issue 9")
+            Try
+                Return New SdeWorkspaceFactoryClass().OpenFromFile(ConnectionFile.FullName, 0)
+            Catch ex As Exception
+                Return Nothing
+            End Try
         End Function
     End Class
 
@@ -147,8 +155,13 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Workspace
     ''' </summary>
     Public Class FileWorkspace
 
+        ''' <summary>The geodatabase at the path, or Nothing when it cannot be opened.</summary>
         Public Function GetWorkspace(ByVal path As String) As IWorkspace
-            Throw New NotImplementedException("issue 9")
+            Try
+                Return New FileGDBWorkspaceFactoryClass().OpenFromFile(path, 0)
+            Catch ex As Exception
+                Return Nothing
+            End Try
         End Function
 
         ''' <summary>The connection properties of the geodatabase at the path: DATABASE = path.</summary>
@@ -159,7 +172,7 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Workspace
         End Function
 
         Public Function GetWorkspaceName(ByVal workspace As IWorkspace) As IWorkspaceName
-            Throw New NotImplementedException("issue 9")
+            Return CType(CType(workspace, IDataset).FullName, IWorkspaceName)
         End Function
     End Class
 
@@ -168,12 +181,17 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Workspace
     ''' </summary>
     Public Class PersonalWorkspace
 
+        ''' <summary>The geodatabase in the file, or Nothing when it cannot be opened.</summary>
         Public Function GetWorkspace(ByVal path As String) As IWorkspace
-            Throw New NotImplementedException("issue 9")
+            Try
+                Return New AccessWorkspaceFactoryClass().OpenFromFile(path, 0)
+            Catch ex As Exception
+                Return Nothing
+            End Try
         End Function
 
         Public Function GetWorkspaceName(ByVal workspace As IWorkspace) As IWorkspaceName
-            Throw New NotImplementedException("issue 9")
+            Return CType(CType(workspace, IDataset).FullName, IWorkspaceName)
         End Function
     End Class
 
@@ -206,7 +224,7 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Workspace
         End Function
 
         Public Function GetWorkspaceName(ByVal workspace As IWorkspace) As IWorkspaceName
-            Throw New NotImplementedException("issue 9")
+            Return CType(CType(workspace, IDataset).FullName, IWorkspaceName)
         End Function
     End Class
 
@@ -228,11 +246,16 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Workspace
 
         Public Function GetWorkspace(ByVal server As String, ByVal instanceName As String, ByVal database As String, _
                                      ByVal user As String, ByVal password As String, ByVal version As String) As IWorkspace
-            Throw New NotImplementedException("issue 9")
+            Dim properties As IPropertySet = New SDEWorkspace().SetPropertySet(server, instanceName, database, version, String.Empty, user, password)
+            Return New SdeWorkspaceFactoryClass().Open(properties, 0)
         End Function
 
+        ''' <summary>The connection that the ArcSDE connection properties describe.</summary>
         Public Function GetConnection(ByVal properties As IPropertySet) As EsriGeodatabaseConnection
-            Throw New NotImplementedException("issue 9")
+            Dim connection As New EsriGeodatabaseConnection(CStr(properties.GetProperty("SERVER")), CStr(properties.GetProperty("INSTANCE")), CStr(properties.GetProperty("DATABASE")), _
+                                                            CStr(properties.GetProperty("USER")), CStr(properties.GetProperty("PASSWORD")), CStr(properties.GetProperty("VERSION")))
+            If "OSA".Equals(properties.GetProperty("AUTHENTICATION_MODE")) Then connection.OSA = "OSA"
+            Return connection
         End Function
     End Class
 End Namespace

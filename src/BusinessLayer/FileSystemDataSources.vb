@@ -19,7 +19,7 @@ Namespace Global.Galrono.Compass.BusinessLayer.DataSources.FileSystem
 
         Protected Sub New(ByVal name As String, ByVal fullName As String)
             MyBase.New(name)
-            _fullName = fullName
+            _fullName = If(String.IsNullOrEmpty(fullName), fullName, System.IO.Path.GetFullPath(fullName))
         End Sub
 
         ''' <summary>The path of the file or folder that holds the data.</summary>
