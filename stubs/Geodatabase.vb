@@ -74,6 +74,8 @@ Namespace ESRI.ArcGIS.Geodatabase
         ReadOnly Property FullName As IName
         ReadOnly Property Type As esriDatasetType
         ReadOnly Property Workspace As IWorkspace
+        ' Copies the dataset into another workspace under the name given (stubs/DatasetCopy.vb).
+        Function Copy(copyName As String, copyWorkspace As IWorkspace) As IDataset
     End Interface
 
     Public Interface IDatasetName

@@ -1,4 +1,5 @@
 Imports System.IO
+Imports ESRI.ArcGIS.DataSourcesGDB
 Imports ESRI.ArcGIS.Geodatabase
 Imports Galrono.Compass.BusinessLayer.Spatial
 
@@ -15,33 +16,93 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Offline
             Me.Destination = destination
         End Sub
 
+        ''' <summary>A CAD drawing with its world and projection files.</summary>
         Public Sub CadDataset(ByVal file As FileInfo, ByRef outPath As String)
-            Throw New NotImplementedException("issue 11")
+            outPath = CopyFile(file, Destination)
         End Sub
 
+        ''' <summary>A shapefile: .shp, .shx and .dbf (each must be there) and every other sidecar.</summary>
         Public Sub ShapeFile(ByVal file As FileInfo, ByRef outPath As String)
-            Throw New NotImplementedException("issue 11")
+            For Each required As String In New String() {".shx", ".dbf"}
+                Dim part As String = System.IO.Path.ChangeExtension(file.FullName, required)
+                If Not System.IO.File.Exists(part) Then Throw New FileNotFoundException("The shapefile " & file.FullName & " has no " & required & " file", part)
+            Next
+            outPath = CopyFile(file, Destination)
         End Sub
 
         Public Sub SdcDataset(ByVal file As FileInfo, ByRef outPath As String)
-            Throw New NotImplementedException("issue 11")
+            outPath = CopyFile(file, Destination)
         End Sub
 
+        ''' <summary>A grid folder, with the info folder of its workspace.</summary>
         Public Sub Grid(ByVal directory As DirectoryInfo, ByRef outPath As String)
-            Throw New NotImplementedException("issue 11")
+            outPath = CopyArcInfoFolder(directory, Destination)
         End Sub
 
         Public Sub TinDirectory(ByVal directory As DirectoryInfo, ByRef outPath As String)
-            Throw New NotImplementedException("issue 11")
+            outPath = CopyFolder(directory, Destination)
         End Sub
 
+        ''' <summary>
+        ''' One coverage of a VPF database: the database's own files (dht and the other tables) and
+        ''' the coverage's folder; outPath is the copied database folder.
+        ''' </summary>
         Public Sub VPFCoverage(ByVal path As String, ByVal name As String, ByRef outPath As String)
-            Throw New NotImplementedException("issue 11")
+            Dim database As New DirectoryInfo(path)
+            Dim copy As DirectoryInfo = Destination.CreateSubdirectory(database.Name)
+            CopyFolder(New DirectoryInfo(System.IO.Path.Combine(path, name)), copy)
+            For Each table As FileInfo In database.GetFiles()
+                table.CopyTo(System.IO.Path.Combine(copy.FullName, table.Name), True)
+            Next
+            outPath = copy.FullName
         End Sub
 
+        ''' <summary>An RPF dataset: the folder holding its table of contents (name) and its frames.</summary>
         Public Sub RPFDataset(ByVal path As String, ByVal name As String, ByRef outPath As String)
-            Throw New NotImplementedException("issue 11")
+            Dim tableOfContents As String = System.IO.Path.Combine(path, name)
+            If Not System.IO.File.Exists(tableOfContents) Then Throw New FileNotFoundException("No RPF table of contents at " & tableOfContents, tableOfContents)
+            outPath = CopyFolder(New DirectoryInfo(path), Destination)
         End Sub
+
+        ''' <summary>
+        ''' Copies the file and every file beside it named &lt;name&gt;.* into the destination; returns
+        ''' the copy of the file.
+        ''' </summary>
+        Friend Shared Function CopyFile(ByVal file As FileInfo, ByVal destination As DirectoryInfo) As String
+            Dim baseName As String = System.IO.Path.GetFileNameWithoutExtension(file.Name)
+            Dim copy As String = System.IO.Path.Combine(destination.FullName, file.Name)
+            destination.Create()
+            file.CopyTo(copy, True)
+            For Each sidecar As FileInfo In file.Directory.GetFiles()
+                If sidecar.Name.StartsWith(baseName & ".", StringComparison.OrdinalIgnoreCase) Then
+                    sidecar.CopyTo(System.IO.Path.Combine(destination.FullName, sidecar.Name), True)
+                End If
+            Next
+            Return copy
+        End Function
+
+        ''' <summary>Copies the folder, with everything in it, into the destination; returns the copy.</summary>
+        Friend Shared Function CopyFolder(ByVal directory As DirectoryInfo, ByVal destination As DirectoryInfo) As String
+            Dim copy As DirectoryInfo = destination.CreateSubdirectory(directory.Name)
+            For Each item As FileInfo In directory.GetFiles()
+                item.CopyTo(System.IO.Path.Combine(copy.FullName, item.Name), True)
+            Next
+            For Each folder As DirectoryInfo In directory.GetDirectories()
+                CopyFolder(folder, copy)
+            Next
+            Return copy.FullName
+        End Function
+
+        ''' <summary>
+        ''' A folder of an ArcInfo workspace (coverage or grid): the folder and the workspace's info
+        ''' folder that holds its tables.
+        ''' </summary>
+        Friend Shared Function CopyArcInfoFolder(ByVal directory As DirectoryInfo, ByVal destination As DirectoryInfo) As String
+            Dim copy As String = CopyFolder(directory, destination)
+            Dim info As New DirectoryInfo(System.IO.Path.Combine(directory.Parent.FullName, "info"))
+            If info.Exists Then CopyFolder(info, destination)
+            Return copy
+        End Function
     End Class
 
     ''' <summary>
@@ -55,8 +116,11 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Offline
             Me.Destination = destination
         End Sub
 
+        ''' <summary>
+        ''' Copies the map document and the data of its layers; the copy points at the copied data.
+        ''' </summary>
         Public Sub MXDFile(ByVal fileName As String, ByVal reference As IReference, ByRef outPath As String)
-            Throw New NotImplementedException("issue 11")
+            Call New Global.Galrono.Compass.Map.ArcMap.LayerFile().RePathLayer(New FileInfo(fileName), Destination, outPath)
         End Sub
     End Class
 
@@ -71,8 +135,9 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Offline
             Me.Destination = destination
         End Sub
 
+        ''' <summary>Copies the coverage folder and its workspace's info folder.</summary>
         Public Sub CopyCovererage(ByVal directory As DirectoryInfo, ByRef outPath As String)
-            Throw New NotImplementedException("issue 11")
+            outPath = FileSystem.CopyArcInfoFolder(directory, Destination)
         End Sub
     End Class
 
@@ -110,28 +175,72 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Offline
             Me.Destination = destination
         End Sub
 
+        Private Target As String
+
         Public Sub CopyFeatureClass() Implements IGeodatabase.CopyFeatureClass
-            Throw New NotImplementedException("issue 11")
+            Copy(esriDatasetType.esriDTFeatureClass)
         End Sub
 
         Public Sub CopyFeaturedataset() Implements IGeodatabase.CopyFeaturedataset
-            Throw New NotImplementedException("issue 11")
+            Copy(esriDatasetType.esriDTFeatureDataset)
         End Sub
 
         Public Sub CopyRasterCatalog() Implements IGeodatabase.CopyRasterCatalog
-            Throw New NotImplementedException("issue 11")
+            Copy(esriDatasetType.esriDTRasterCatalog)
         End Sub
 
         Public Sub CopyRasterDataset() Implements IGeodatabase.CopyRasterDataset
-            Throw New NotImplementedException("issue 11")
+            Copy(esriDatasetType.esriDTRasterDataset)
         End Sub
 
+        ''' <summary>The file geodatabase in the destination that holds the copy.</summary>
         Public ReadOnly Property TargetPath() As String Implements IGeodatabase.TargetPath
             Get
-                Throw New NotImplementedException("issue 11")
+                Return Target
             End Get
         End Property
+
+        ''' <summary>
+        ''' Copies the dataset into the file geodatabase of the destination named like the source
+        ''' geodatabase (an ArcSDE database: its DATABASE), made when it is not there yet.
+        ''' </summary>
+        Private Sub Copy(ByVal type As esriDatasetType)
+            Dim source As IWorkspace = SourceWorkspace
+            If source Is Nothing Then source = Geodatabases.Opened(New Workspace.FileWorkspace().GetWorkspace(SourceDirectory.FullName), SourceDirectory.FullName)
+            Dim name As String = System.IO.Path.GetFileNameWithoutExtension(source.PathName)
+            If String.IsNullOrEmpty(name) Then name = CStr(CType(CType(source, IDataset).FullName, IWorkspaceName).ConnectionProperties.GetProperty("DATABASE"))
+
+            Dim factory As New FileGDBWorkspaceFactoryClass
+            Target = System.IO.Path.Combine(Destination.FullName, name & ".gdb")
+            If Not Directory.Exists(Target) Then factory.Create(Destination.FullName, name, Nothing, 0)
+            Geodatabases.CopyDataset(source, DatasetName, type, factory.OpenFromFile(Target, 0))
+        End Sub
     End Class
+
+    ''' <summary>
+    ''' Finding a dataset of a geodatabase and copying it into another.
+    ''' </summary>
+    Friend Module Geodatabases
+
+        Function Opened(ByVal workspace As IWorkspace, ByVal path As String) As IWorkspace
+            If workspace Is Nothing Then Throw New IOException("No geodatabase can be opened at " & path)
+            Return workspace
+        End Function
+
+        Sub CopyDataset(ByVal source As IWorkspace, ByVal name As String, ByVal type As esriDatasetType, ByVal target As IWorkspace)
+            Dim dataset As IDataset = Nothing
+            If type = esriDatasetType.esriDTFeatureClass Then
+                dataset = CType(CType(source, IFeatureWorkspace).OpenFeatureClass(name), IDataset)
+            Else
+                Dim datasets As IEnumDataset = source.Datasets(type)
+                Do
+                    dataset = datasets.Next()
+                Loop Until dataset Is Nothing OrElse String.Equals(dataset.BrowseName, name, StringComparison.OrdinalIgnoreCase)
+                If dataset Is Nothing Then Throw New IOException("No dataset " & name & " in " & source.PathName)
+            End If
+            dataset.Copy(dataset.BrowseName, target)
+        End Sub
+    End Module
 
     ''' <summary>
     ''' Copies a dataset of a personal geodatabase.
@@ -150,25 +259,37 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Offline
         End Sub
 
         Public Sub CopyFeatureClass() Implements IGeodatabase.CopyFeatureClass
-            Throw New NotImplementedException("issue 11")
+            Copy(esriDatasetType.esriDTFeatureClass)
         End Sub
 
         Public Sub CopyFeaturedataset() Implements IGeodatabase.CopyFeaturedataset
-            Throw New NotImplementedException("issue 11")
+            Copy(esriDatasetType.esriDTFeatureDataset)
         End Sub
 
         Public Sub CopyRasterCatalog() Implements IGeodatabase.CopyRasterCatalog
-            Throw New NotImplementedException("issue 11")
+            Copy(esriDatasetType.esriDTRasterCatalog)
         End Sub
 
         Public Sub CopyRasterDataset() Implements IGeodatabase.CopyRasterDataset
-            Throw New NotImplementedException("issue 11")
+            Copy(esriDatasetType.esriDTRasterDataset)
         End Sub
 
+        ''' <summary>The personal geodatabase (.mdb) in the destination that holds the copy.</summary>
         Public ReadOnly Property TargetPath() As String Implements IGeodatabase.TargetPath
             Get
-                Throw New NotImplementedException("issue 11")
+                Return System.IO.Path.Combine(Destination.FullName, System.IO.Path.GetFileName(SourceFile))
             End Get
         End Property
+
+        ''' <summary>
+        ''' Copies the dataset into the personal geodatabase of the destination named like the
+        ''' source, made when it is not there yet.
+        ''' </summary>
+        Private Sub Copy(ByVal type As esriDatasetType)
+            Dim source As IWorkspace = Geodatabases.Opened(New Workspace.PersonalWorkspace().GetWorkspace(SourceFile), SourceFile)
+            Dim factory As New AccessWorkspaceFactoryClass
+            If Not File.Exists(TargetPath) Then factory.Create(Destination.FullName, System.IO.Path.GetFileName(SourceFile), Nothing, 0)
+            Geodatabases.CopyDataset(source, DatasetName, type, factory.OpenFromFile(TargetPath, 0))
+        End Sub
     End Class
 End Namespace

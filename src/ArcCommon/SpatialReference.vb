@@ -207,7 +207,7 @@ Namespace Global.Galrono.Compass.Map.Arccommon.SpatialReference
         End Property
 
         ''' <summary>A point, a polyline or a closed polygon; Nothing when there are no coordinates.</summary>
-        Private Shared Function ToShape(ByVal geometry As CompassSpatial.Geometry) As IGeometry
+        Friend Shared Function ToShape(ByVal geometry As CompassSpatial.Geometry) As IGeometry
             If geometry.CoordinateCollection.Count = 0 Then Return Nothing
             If geometry.GeometryType = CompassSpatial.SpatialReferenceType.Point Then
                 Dim point As IPoint = New ESRI.ArcGIS.Geometry.Point

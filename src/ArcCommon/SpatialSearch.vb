@@ -1,4 +1,5 @@
 Imports ESRI.ArcGIS.Geodatabase
+Imports ESRI.ArcGIS.Geometry
 Imports Galrono.Compass.BusinessLayer.Spatial
 
 Namespace Global.Galrono.Compass.Map.Arccommon.SpatialSearch
@@ -6,6 +7,8 @@ Namespace Global.Galrono.Compass.Map.Arccommon.SpatialSearch
     ''' A geodatabase a spatial search runs in.
     ''' </summary>
     Public Interface IGeoDatabaseSearch
+        ''' <summary>Whether the two shapes meet, tested by the geodatabase.</summary>
+        Function Meets(ByVal shape As ESRI.ArcGIS.Geometry.IGeometry, ByVal area As ESRI.ArcGIS.Geometry.IGeometry) As Boolean
     End Interface
 
     ''' <summary>
@@ -23,6 +26,10 @@ Namespace Global.Galrono.Compass.Map.Arccommon.SpatialSearch
             Me.Server = server
             Me.Database = database
         End Sub
+
+        Public Function Meets(ByVal shape As ESRI.ArcGIS.Geometry.IGeometry, ByVal area As ESRI.ArcGIS.Geometry.IGeometry) As Boolean Implements IGeoDatabaseSearch.Meets
+            Return Not CType(shape, IRelationalOperator).Disjoint(area)
+        End Function
     End Class
 
     ''' <summary>
@@ -33,8 +40,27 @@ Namespace Global.Galrono.Compass.Map.Arccommon.SpatialSearch
         Friend Sub New()
         End Sub
 
+        ''' <summary>
+        ''' Whether any geometry of the reference meets any geometry of the search area (both in
+        ''' WGS 84), as the geodatabase tests it.
+        ''' </summary>
         Public Function Search(ByVal geodatabase As IGeoDatabaseSearch, ByVal reference As IReference, ByVal compassSearch As Global.Galrono.Compass.BusinessLayer.Spatial.Search) As Boolean
-            Throw New NotImplementedException("issue 11")
+            Dim areas = Shapes(compassSearch.Reference)
+            For Each shape In Shapes(reference)
+                For Each area In areas
+                    If geodatabase.Meets(shape, area) Then Return True
+                Next
+            Next
+            Return False
+        End Function
+
+        Private Shared Function Shapes(ByVal reference As IReference) As List(Of ESRI.ArcGIS.Geometry.IGeometry)
+            Dim found As New List(Of ESRI.ArcGIS.Geometry.IGeometry)
+            For Each geometry As Global.Galrono.Compass.BusinessLayer.Spatial.Geometry In reference.GeometryCollection
+                Dim shape = Global.Galrono.Compass.Map.Arccommon.SpatialReference.DisplaySpatialReference.ToShape(geometry)
+                If shape IsNot Nothing Then found.Add(shape)
+            Next
+            Return found
         End Function
     End Class
 

@@ -11,8 +11,35 @@ Namespace Global.Galrono.Compass.Map.ArcMap
         ''' data; outPath is set to the new layer file.
         ''' </summary>
         Public Sub RePathLayer(ByVal layerFile As FileInfo, ByVal destination As DirectoryInfo, ByRef outPath As String)
-            Throw New NotImplementedException("issue 11")
+            Dim lines As New List(Of String)
+            For Each line As String In File.ReadAllLines(layerFile.FullName)
+                If line.Trim().Length = 0 Then Continue For
+                lines.Add(CopyData(Path.Combine(layerFile.DirectoryName, line.Trim()), destination))
+            Next
+            outPath = Path.Combine(destination.FullName, layerFile.Name)
+            File.WriteAllLines(outPath, lines)
         End Sub
+
+        ''' <summary>
+        ''' Copies one layer's data into the destination: a file with its sidecars, a folder, or for a
+        ''' dataset path inside a geodatabase the geodatabase. Returns the copy's path relative to the
+        ''' destination.
+        ''' </summary>
+        Private Shared Function CopyData(ByVal source As String, ByVal destination As DirectoryInfo) As String
+            Dim container As String = source
+            Do Until File.Exists(container) OrElse Directory.Exists(container) AndAlso (container = source OrElse container.EndsWith(".gdb", StringComparison.OrdinalIgnoreCase))
+                container = Path.GetDirectoryName(container)
+                If container Is Nothing Then Throw New FileNotFoundException("No data at " & source, source)
+            Loop
+
+            Dim copy As String
+            If File.Exists(container) Then
+                copy = Global.Galrono.Compass.Map.Arccommon.Offline.FileSystem.CopyFile(New FileInfo(container), destination)
+            Else
+                copy = Global.Galrono.Compass.Map.Arccommon.Offline.FileSystem.CopyFolder(New DirectoryInfo(container), destination)
+            End If
+            Return Path.GetFileName(copy) & source.Substring(container.Length)
+        End Function
 
     End Class
 End Namespace
