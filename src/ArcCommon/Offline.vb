@@ -83,8 +83,9 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Offline
 
         ''' <summary>Copies the folder, with everything in it, into the destination; returns the copy.</summary>
         Friend Shared Function CopyFolder(ByVal directory As DirectoryInfo, ByVal destination As DirectoryInfo) As String
+            Dim items As FileInfo() = directory.GetFiles()
             Dim copy As DirectoryInfo = destination.CreateSubdirectory(directory.Name)
-            For Each item As FileInfo In directory.GetFiles()
+            For Each item As FileInfo In items
                 item.CopyTo(System.IO.Path.Combine(copy.FullName, item.Name), True)
             Next
             For Each folder As DirectoryInfo In directory.GetDirectories()

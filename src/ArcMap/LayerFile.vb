@@ -26,11 +26,13 @@ Namespace Global.Galrono.Compass.Map.ArcMap
         ''' destination.
         ''' </summary>
         Private Shared Function CopyData(ByVal source As String, ByVal destination As DirectoryInfo) As String
-            Dim container As String = source
-            Do Until File.Exists(container) OrElse Directory.Exists(container) AndAlso (container = source OrElse container.EndsWith(".gdb", StringComparison.OrdinalIgnoreCase))
+            Dim container As String = Path.GetDirectoryName(source)
+            Do Until container Is Nothing OrElse Path.GetExtension(container).Equals(".gdb", StringComparison.OrdinalIgnoreCase) _
+                                          OrElse Path.GetExtension(container).Equals(".mdb", StringComparison.OrdinalIgnoreCase)
                 container = Path.GetDirectoryName(container)
-                If container Is Nothing Then Throw New FileNotFoundException("No data at " & source, source)
             Loop
+            If container Is Nothing Then container = source
+            If Not File.Exists(container) AndAlso Not Directory.Exists(container) Then Throw New FileNotFoundException("No data at " & source, source)
 
             Dim copy As String
             If File.Exists(container) Then
