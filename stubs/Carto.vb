@@ -67,8 +67,9 @@ Namespace ESRI.ArcGIS.Carto
     Public Class LayerFactoryHelperClass
         Implements ILayerFactoryHelper
 
+        ' The layers of a file name (a data file or folder) or a dataset name (DataLayers.vb).
         Public Function CreateLayersFromName(name As IName) As IEnumLayer Implements ILayerFactoryHelper.CreateLayersFromName
-            Throw New NotImplementedException("issue 10")
+            Return New EnumLayer(DataLayers.FromName(name))
         End Function
     End Class
 

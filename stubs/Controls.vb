@@ -239,8 +239,19 @@ Namespace ESRI.ArcGIS.Controls
                 String.Equals(IO.Path.GetExtension(fileName), ".mxd", StringComparison.OrdinalIgnoreCase)
         End Function
 
+        ' The document's layers replace the map's, first line on top; the map takes the first
+        ' layer's reference and shows them all.
         Public Sub LoadMxFile(fileName As String)
-            Throw New NotImplementedException("issue 10")
+            If Not CheckMxFile(fileName) Then Throw New ArgumentException("Not a map document: " & fileName)
+            Dim layers As List(Of ILayer) = DataLayers.FromPath(fileName)
+            mMap.ClearLayers()
+            For index As Integer = layers.Count - 1 To 0 Step -1
+                mMap.InsertLayer(layers(index), 0)
+            Next
+            Dim first As ESRI.ArcGIS.Geodatabase.IGeoDataset = layers.OfType(Of ESRI.ArcGIS.Geodatabase.IGeoDataset)().FirstOrDefault()
+            If first IsNot Nothing Then mMap.SpatialReference = first.SpatialReference
+            mMap.Extent = mMap.FullExtent
+            mMap.Refresh()
         End Sub
     End Class
 

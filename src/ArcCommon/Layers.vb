@@ -1,7 +1,9 @@
 Imports System.IO
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Controls
+Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Geodatabase
+Imports ESRI.ArcGIS.Geometry
 
 Namespace Global.Galrono.Compass.Map.Arccommon.Layers
     ''' <summary>
@@ -12,8 +14,14 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Layers
         Private Sub New()
         End Sub
 
+        ''' <summary>
+        ''' A map left without a coordinate system (as RemoveAllLayers leaves it) gets the unknown
+        ''' one, so that its readout and the steps after a drop see a system.
+        ''' </summary>
         Public Shared Sub Check(ByVal map As IMap)
-            Throw New NotImplementedException("issue 10")
+            If map.SpatialReference Is Nothing Then
+                map.SpatialReference = New UnknownCoordinateSystemClass
+            End If
         End Sub
     End Class
 
@@ -39,55 +47,116 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Layers
         End Sub
 
         Public Sub CadDatasetLayer(ByVal file As FileInfo)
-            Throw New NotImplementedException("issue 10")
+            MapControl.AddLayer(CadDataset(file))
         End Sub
 
         Public Sub CadDrawingFile(ByVal file As FileInfo)
-            Throw New NotImplementedException("issue 10")
+            AddLayers(file.FullName)
         End Sub
 
         Public Sub CoverageFeatureDataset(ByVal directory As DirectoryInfo, ByVal map As IMap)
-            Throw New NotImplementedException("issue 10")
+            For Each layer As ILayer In PathLayers(directory.FullName)
+                map.AddLayer(layer)
+            Next
         End Sub
 
         Public Sub Grid(ByVal directory As DirectoryInfo)
-            Throw New NotImplementedException("issue 10")
+            AddLayers(directory.FullName)
         End Sub
 
         Public Sub LayerFile(ByVal file As FileInfo)
-            Throw New NotImplementedException("issue 10")
+            AddLayers(file.FullName)
         End Sub
 
         Public Sub File(ByVal file As FileInfo)
-            Throw New NotImplementedException("issue 10")
+            AddLayers(file.FullName)
         End Sub
 
         Public Sub Tin(ByVal directory As DirectoryInfo)
-            Throw New NotImplementedException("issue 10")
+            AddLayers(directory.FullName)
         End Sub
 
+        ''' <summary>
+        ''' The VPF coverage of that name: the subfolder of the VPF folder.
+        ''' </summary>
         Public Sub VPF(ByVal directory As DirectoryInfo, ByVal map As IMap, ByVal name As String)
-            Throw New NotImplementedException("issue 10")
+            For Each layer As ILayer In PathLayers(Path.Combine(directory.FullName, name))
+                map.AddLayer(layer)
+            Next
         End Sub
 
         Public Sub FeatureClass(ByVal workspace As IWorkspace, ByVal name As String, ByVal layerName As String)
-            Throw New NotImplementedException("issue 10")
+            Dim layer As ILayer = DatasetLayer(workspace, name, esriDatasetType.esriDTFeatureClass)
+            layer.Name = layerName
+            MapControl.AddLayer(layer)
         End Sub
 
         Public Sub FeatureDataset(ByVal workspace As IWorkspace, ByVal name As String)
-            Throw New NotImplementedException("issue 10")
+            MapControl.AddLayer(DatasetLayer(workspace, name, esriDatasetType.esriDTFeatureDataset))
         End Sub
 
         Public Sub RasterCatalog(ByVal workspace As IWorkspace, ByVal name As String)
-            Throw New NotImplementedException("issue 10")
+            MapControl.AddLayer(DatasetLayer(workspace, name, esriDatasetType.esriDTRasterCatalog))
         End Sub
 
         Public Sub RasterDataset(ByVal workspace As IWorkspace, ByVal name As String)
-            Throw New NotImplementedException("issue 10")
+            MapControl.AddLayer(DatasetLayer(workspace, name, esriDatasetType.esriDTRasterDataset))
         End Sub
 
+        ''' <summary>
+        ''' The RPF dataset whose table of contents is the named file in the folder.
+        ''' </summary>
         Public Sub RpfDataset(ByVal directory As DirectoryInfo, ByVal name As String)
-            Throw New NotImplementedException("issue 10")
+            AddLayers(Path.Combine(directory.FullName, name))
         End Sub
+
+        ''' <summary>
+        ''' Adds the layers of a file or folder, the first on top.
+        ''' </summary>
+        Private Sub AddLayers(ByVal path As String)
+            Dim layers As List(Of ILayer) = PathLayers(path)
+            For index As Integer = layers.Count - 1 To 0 Step -1
+                MapControl.AddLayer(layers(index))
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' The layers the layer factory makes from a file or folder.
+        ''' </summary>
+        Friend Shared Function PathLayers(ByVal path As String) As List(Of ILayer)
+            Dim fileName As IFileName = New FileNameClass
+            fileName.Path = path
+            Return NameLayers(CType(fileName, IName))
+        End Function
+
+        Friend Shared Function NameLayers(ByVal name As IName) As List(Of ILayer)
+            Dim layers As New List(Of ILayer)
+            Dim factory As ILayerFactoryHelper = New LayerFactoryHelperClass
+            Dim enumLayer As IEnumLayer = factory.CreateLayersFromName(name)
+            enumLayer.Reset()
+            Dim layer As ILayer = enumLayer.Next()
+            Do While layer IsNot Nothing
+                layers.Add(layer)
+                layer = enumLayer.Next()
+            Loop
+            Return layers
+        End Function
+
+        ''' <summary>
+        ''' A CAD drawing as a feature dataset: a group layer named for the file, holding its layers.
+        ''' </summary>
+        Friend Shared Function CadDataset(ByVal file As FileInfo) As ILayer
+            Dim group As New GroupLayer With {.Name = Path.GetFileNameWithoutExtension(file.Name)}
+            group.Layers.AddRange(PathLayers(file.FullName))
+            Return group
+        End Function
+
+        ''' <summary>
+        ''' The one layer of a geodatabase dataset, found by its name and type in the workspace.
+        ''' </summary>
+        Friend Shared Function DatasetLayer(ByVal workspace As IWorkspace, ByVal name As String, ByVal type As esriDatasetType) As ILayer
+            If workspace Is Nothing Then Throw New ArgumentNullException("workspace", "No workspace for " & name)
+            Return NameLayers(New DatasetNameClass(New WorkspaceNameClass(workspace), name, type))(0)
+        End Function
     End Class
 End Namespace

@@ -25,7 +25,14 @@ Namespace Global.Galrono.Compass.Map.ArcMap.Dialogs
         ''' Shows the dialog and adds the picked datasets to the map as layers.
         ''' </summary>
         Public Shared Sub AddLayerDialog(ByVal mapControl As ESRI.ArcGIS.Controls.IMapControl2)
-            Throw New NotImplementedException("issue 10")
+            Dim dialog As New LayerDialog
+            dialog.Show(String.Empty)
+            If dialog.Datasets Is Nothing Then Return
+            For Each picked As DialogDataset In dialog.Datasets
+                For Each layer As ESRI.ArcGIS.Carto.ILayer In Arccommon.Layers.Preview.NameLayers(picked.Dataset.FullName)
+                    mapControl.AddLayer(layer)
+                Next
+            Next
         End Sub
 
         Public Class DialogDatasets
