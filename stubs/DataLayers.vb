@@ -118,7 +118,7 @@ Namespace ESRI.ArcGIS.Carto
 
         Public Function FromName(name As IName) As List(Of ILayer)
             If TypeOf name Is IFileName Then Return FromPath(CType(name, IFileName).Path)
-            If TypeOf name Is IDatasetName Then Return FromDatasetName(CType(name, IDatasetName))
+            If TypeOf name Is DatasetNameClass Then Return FromDatasetName(CType(name, DatasetNameClass))
             Throw New ArgumentException("No layer can be made from this name.")
         End Function
 
@@ -197,73 +197,34 @@ Namespace ESRI.ArcGIS.Carto
         End Function
 
         ''' <summary>
-        ''' The layers of a dataset in its workspace folder: the entry of that name, else the one
-        ''' named name.* of the dataset's kind (feature classes also inside feature datasets).
+        ''' The layers of a dataset name (Workspaces.vb): a feature dataset or raster catalog gives
+        ''' one group layer named for it. A name made from a workspace name alone is looked up in
+        ''' that workspace, opened again.
         ''' </summary>
-        Public Function FromDatasetName(name As IDatasetName) As List(Of ILayer)
-            Dim folder As String = name.WorkspaceName.PathName
-            Dim path As String = IO.Path.Combine(folder, name.Name)
-            If IO.File.Exists(path) OrElse IO.Directory.Exists(path) Then Return FromPath(path)
-            For Each entry In IO.Directory.GetFileSystemEntries(folder, name.Name & ".*", IO.SearchOption.AllDirectories).OrderBy(Function(e) e.Length)
-                Dim extension As String = IO.Path.GetExtension(entry).ToLowerInvariant()
-                Select Case name.Type
-                    Case esriDatasetType.esriDTFeatureClass
-                        If extension = ".shp" Then Return FromPath(entry)
-                    Case esriDatasetType.esriDTRasterDataset
-                        If RasterExtensions.Contains(extension) Then Return FromPath(entry)
-                    Case esriDatasetType.esriDTRasterCatalog
-                        If extension = ".rastercatalog" Then Return FromPath(entry)
-                    Case Else
-                        Return FromPath(entry)
-                End Select
-            Next
-            Throw New ArgumentException("No dataset " & name.Name & " in " & folder)
+        Public Function FromDatasetName(name As DatasetNameClass) As List(Of ILayer)
+            If name.Path Is Nothing Then
+                Dim found As DatasetNameClass = OpenWorkspace(name.WorkspaceName).Find(name.Name, name.Type)
+                If found Is Nothing Then Throw New ArgumentException("No dataset " & name.Name & " in " & name.WorkspaceName.PathName)
+                Return FromDatasetName(found)
+            End If
+            If name.Type <> esriDatasetType.esriDTFeatureDataset AndAlso name.Type <> esriDatasetType.esriDTRasterCatalog Then Return FromPath(name.Path)
+            Dim result As New GroupLayer With {.Name = name.Name}
+            If IO.Directory.Exists(name.Path) Then result.Layers.AddRange(Members(New IO.DirectoryInfo(name.Path))) Else result.Layers.AddRange(FromPath(name.Path))
+            Return New List(Of ILayer) From {result}
+        End Function
+
+        Private Function OpenWorkspace(name As IWorkspaceName) As FolderWorkspace
+            Select Case name.Category
+                Case "File Geodatabase"
+                    Return CType(New DataSourcesGDB.FileGDBWorkspaceFactoryClass().OpenFromFile(name.PathName, 0), FolderWorkspace)
+                Case "Personal Geodatabase"
+                    Return CType(New DataSourcesGDB.AccessWorkspaceFactoryClass().OpenFromFile(name.PathName, 0), FolderWorkspace)
+                Case "Spatial Database Connection"
+                    Return CType(New DataSourcesGDB.SdeWorkspaceFactoryClass().Open(name.ConnectionProperties, 0, name.PathName), FolderWorkspace)
+            End Select
+            Return New FolderWorkspace(name.Category, name.PathName, name.PathName, esriWorkspaceType.esriFileSystemWorkspace)
         End Function
 
     End Module
-
-End Namespace
-
-Namespace ESRI.ArcGIS.Geodatabase
-
-    ''' <summary>
-    ''' The name of a dataset in a workspace.
-    ''' </summary>
-    Public Class DatasetNameClass
-        Implements IDatasetName, IName
-
-        Public Sub New(workspaceName As IWorkspaceName, name As String, type As esriDatasetType)
-            Me.WorkspaceName = workspaceName
-            Me.Name = name
-            Me.Type = type
-        End Sub
-
-        Public ReadOnly Property Name As String Implements IDatasetName.Name
-        Public ReadOnly Property Type As esriDatasetType Implements IDatasetName.Type
-        Public ReadOnly Property WorkspaceName As IWorkspaceName Implements IDatasetName.WorkspaceName
-    End Class
-
-    ''' <summary>
-    ''' The name of an open workspace: its path, and its category by its kind.
-    ''' </summary>
-    Public Class WorkspaceNameClass
-        Implements IWorkspaceName, IName
-
-        Public Sub New(workspace As IWorkspace)
-            PathName = workspace.PathName
-            Select Case workspace.Type
-                Case esriWorkspaceType.esriRemoteDatabaseWorkspace
-                    Category = "Spatial Database Connection"
-                Case esriWorkspaceType.esriLocalDatabaseWorkspace
-                    Category = If(PathName.EndsWith(".mdb", StringComparison.OrdinalIgnoreCase), "Personal Geodatabase", "File Geodatabase")
-                Case Else
-                    Category = "Folder"
-            End Select
-        End Sub
-
-        Public ReadOnly Property Category As String Implements IWorkspaceName.Category
-        Public ReadOnly Property ConnectionProperties As IPropertySet = New PropertySetClass Implements IWorkspaceName.ConnectionProperties
-        Public ReadOnly Property PathName As String Implements IWorkspaceName.PathName
-    End Class
 
 End Namespace

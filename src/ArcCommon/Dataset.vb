@@ -62,8 +62,11 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Dataset
             Return PathName(Path.Combine(directory.FullName, name))
         End Function
 
+        ''' <summary>
+        ''' A name of the dataset in the named workspace, looked up there when it is used.
+        ''' </summary>
         Public Shared Function CreateGeodatabaseDatasetName(ByVal workspaceName As IWorkspaceName, ByVal name As String, ByVal datasetType As esriDatasetType) As IName
-            Return New DatasetNameClass(workspaceName, name, datasetType)
+            Return New DatasetNameClass(name, datasetType, Nothing, Nothing, workspaceName)
         End Function
 
         ''' <summary>

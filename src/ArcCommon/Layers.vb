@@ -152,11 +152,25 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Layers
         End Function
 
         ''' <summary>
-        ''' The one layer of a geodatabase dataset, found by its name and type in the workspace.
+        ''' The one layer of a geodatabase dataset: a feature class (also inside a feature dataset)
+        ''' opened by name, else the dataset of that name and type at the top of the workspace.
         ''' </summary>
         Friend Shared Function DatasetLayer(ByVal workspace As IWorkspace, ByVal name As String, ByVal type As esriDatasetType) As ILayer
             If workspace Is Nothing Then Throw New ArgumentNullException("workspace", "No workspace for " & name)
-            Return NameLayers(New DatasetNameClass(New WorkspaceNameClass(workspace), name, type))(0)
+            If type = esriDatasetType.esriDTFeatureClass Then
+                Dim featureLayer As IFeatureLayer = New FeatureLayer
+                featureLayer.FeatureClass = CType(workspace, IFeatureWorkspace).OpenFeatureClass(name)
+                featureLayer.Name = name
+                Return featureLayer
+            End If
+            Dim names As IEnumDatasetName = workspace.DatasetNames(type)
+            names.Reset()
+            Dim datasetName As IDatasetName = names.Next()
+            Do While datasetName IsNot Nothing
+                If String.Equals(datasetName.Name, name, StringComparison.OrdinalIgnoreCase) Then Return NameLayers(CType(datasetName, IName))(0)
+                datasetName = names.Next()
+            Loop
+            Throw New ArgumentException("No dataset " & name & " in " & workspace.PathName)
         End Function
     End Class
 End Namespace
