@@ -1,11 +1,11 @@
 ' Stand-in for ArcObjects (ArcGIS Engine): layers made from data on disk, as the layer factory,
 ' the map control's map documents and dataset names need them. No served package reads these
 ' formats, so data is recognised by its files in the plainest form (README): shapefiles, rasters
-' (Rasters.vb), CAD drawings (.dwg, .dxf, .dgn), TIN folders (tdenv.adf), grid folders (hdr.adf),
-' RPF tables of contents (.toc), VPF folders (dht) whose coverages are subfolders, coverage folders
-' (info or .adf), file geodatabase folders (.gdb: shapefiles, feature dataset subfolders, raster
-' files, .rastercatalog subfolders), and layer files and map documents (UTF-8 text, one data-source
-' path a line, relative to the document's folder). It is not the engine.
+' (Rasters.vb), CAD drawings (.dwg, .dxf, .dgn), SDC files (.sdc), TIN folders (tdenv.adf), grid
+' folders (hdr.adf), RPF tables of contents (.toc), VPF folders (dht) whose coverages are
+' subfolders, coverage folders (info or .adf), file geodatabase folders (.gdb: shapefiles, feature
+' dataset subfolders, raster files, .rastercatalog subfolders), and layer files and map documents
+' (UTF-8 text, one data-source path a line, relative to the document's folder). It is not the engine.
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Geodatabase
@@ -56,7 +56,8 @@ Namespace ESRI.ArcGIS.Carto
     End Class
 
     ''' <summary>
-    ''' A layer over a file or folder the stand-in recognises but does not draw (a TIN, a CAD drawing).
+    ''' A layer over a file or folder the stand-in recognises but does not draw (a TIN, a CAD drawing,
+    ''' SDC data).
     ''' </summary>
     Public MustInherit Class DataPathLayer
         Implements ILayer
@@ -80,6 +81,14 @@ Namespace ESRI.ArcGIS.Carto
     End Class
 
     Public Class CadLayer
+        Inherits DataPathLayer
+
+        Public Sub New(file As String)
+            MyBase.New(file)
+        End Sub
+    End Class
+
+    Public Class SdcLayer
         Inherits DataPathLayer
 
         Public Sub New(file As String)
@@ -147,6 +156,8 @@ Namespace ESRI.ArcGIS.Carto
                 layers.Add(New RasterLayer(path, extension.Substring(1).ToUpperInvariant()))
             ElseIf CadExtensions.Contains(extension) Then
                 layers.Add(New CadLayer(path))
+            ElseIf extension = ".sdc" Then
+                layers.Add(New SdcLayer(path))
             Else
                 Throw New ArgumentException("No layer can be made from " & path)
             End If

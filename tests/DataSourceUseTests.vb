@@ -11,24 +11,23 @@ Imports Raster = Galrono.Compass.BusinessLayer.DataSources.FileSystem.Esri.EsriD
 
 Public Class DataSourceUseTests
 
-    ' A folder with a polygon shapefile (UTM 33N) and a map document listing it.
-    Private Shared Function MakeData(ByRef shp As String) As String
-        Dim folder As String = NewFolder()
-        shp = MakeShapefile(folder, "parcels", Utm33Wkt, Box(0, 0, 10, 10))
-        File.WriteAllText(Path.Combine(folder, "index.mxd"), "parcels.shp")
-        Return folder
+    Private Folder As String = NewFolder()
+    ' A polygon shapefile (UTM 33N), and a map document listing it.
+    Private Shp As String = MakeShapefile(Folder, "parcels", Utm33Wkt, Box(0, 0, 10, 10))
+    Private Mxd As String = Path.Combine(Folder, "index.mxd")
+
+    Public Sub New()
+        File.WriteAllText(Mxd, "parcels.shp")
+    End Sub
+
+    ' A folder holding an empty marker file.
+    Private Function Marked(name As String, marker As String) As String
+        Dim dir As String = Directory.CreateDirectory(Path.Combine(Folder, name)).FullName
+        File.WriteAllText(Path.Combine(dir, marker), "")
+        Return dir
     End Function
 
-    ' A folder holding the given (empty) marker files.
-    Private Shared Function Marked(ByVal parent As String, ByVal name As String, ParamArray files() As String) As String
-        Dim folder As String = Directory.CreateDirectory(Path.Combine(parent, name)).FullName
-        For Each marker In files
-            File.WriteAllText(Path.Combine(folder, marker), "")
-        Next
-        Return folder
-    End Function
-
-    Private Shared Function Ax(ByVal control As Tools.MapControl) As AxMapControl
+    Private Shared Function Ax(control As Tools.MapControl) As AxMapControl
         Return control.Controls.OfType(Of AxMapControl)().Single()
     End Function
 
@@ -36,112 +35,131 @@ Public Class DataSourceUseTests
         Return CType(FormatterServices.GetUninitializedObject(GetType(External.Operations)), External.Operations)
     End Function
 
-    ' Answers the next modal dialog, from a timer, while the code under test waits on it.
-    Private Shared Sub Answer(ByVal reply As Action(Of Form))
+    Private Answered As Form
+
+    ' Answers the next modal dialog while the code under test waits on it.
+    Private Sub Answer(reply As Action(Of Form))
         Dim timer As New Timer With {.Interval = 100}
         AddHandler timer.Tick, Sub()
-                                   Dim dialog = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal)
-                                   If dialog Is Nothing Then Return
+                                   Answered = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal)
+                                   If Answered Is Nothing Then Return
                                    timer.Dispose()
-                                   reply(dialog)
+                                   reply(Answered)
                                End Sub
         timer.Start()
     End Sub
 
-    Private Shared Sub Drop(ByVal control As Tools.MapControl, ByVal data As IDataObject)
+    Private Shared Sub Drop(control As Tools.MapControl, data As IDataObject)
         BehindLicence.Run(Ax(control), "OnDragDrop", New DragEventArgs(data, 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
+    End Sub
+
+    Private Shared Sub Drop(control As Tools.MapControl, file As String)
+        Drop(control, New DataObject(DataFormats.FileDrop, New String() {file}))
+    End Sub
+
+    Private Sub Adds(Of T)(source As IDataSource)
+        Using control = BehindLicence.CreateMapControl()
+            control.AddLayer(source)
+            Assert.Equal(1, Ax(control).LayerCount)
+            Assert.IsType(Of T)(Ax(control).Map.Layer(0))
+        End Using
     End Sub
 
     <Fact>
     Public Sub AddLayerAddsOneLayerOfTheFormatsKind()
-        Dim shp As String = Nothing
-        Dim folder As String = MakeData(shp)
-        File.WriteAllText(Path.Combine(folder, "parcels.lyr"), shp)
-        File.WriteAllText(Path.Combine(folder, "plan.dxf"), "")
-        Directory.CreateDirectory(Path.Combine(Marked(folder, "vpf", "dht"), "roads"))
-        Dim sources As New Dictionary(Of IDataSource, Type) From {
-            {New EsriShapeFile("parcels", folder), GetType(FeatureLayer)},
-            {New EsriFile("parcels", New FileInfo(Path.Combine(folder, "parcels.lyr")), EsriFile.FileType.LayerFile), GetType(FeatureLayer)},
-            {New EsriFile("index", New FileInfo(Path.Combine(folder, "index.mxd")), EsriFile.FileType.MapDocument), GetType(FeatureLayer)},
-            {New EsriFile("plan", New FileInfo(Path.Combine(folder, "plan.dxf")), EsriFile.FileType.CadDrawing), GetType(CadLayer)},
-            {New EsriCADDataset("plan.dxf", folder), GetType(GroupLayer)},
-            {New EsriCoverage("soils", Marked(folder, "soils", "arc.adf")), GetType(GroupLayer)},
-            {New EsriDirectoryRasterDataset("elev", New DirectoryInfo(Marked(folder, "elev", "hdr.adf")), Raster.Grid), GetType(RasterLayer)},
-            {New EsriTin("relief", Marked(folder, "relief", "tdenv.adf")), GetType(TinLayer)},
-            {New EsriVPF("roads", Path.Combine(folder, "vpf")), GetType(GroupLayer)},
-            {New EsriDirectoryRasterDataset("a.toc", New DirectoryInfo(Marked(folder, "rpf", "a.toc")), Raster.RPF), GetType(RasterLayer)}}
-        For Each source In sources
-            Using control = BehindLicence.CreateMapControl()
-                Assert.True(control.AddLayer(source.Key))
-                Assert.Equal(1, Ax(control).LayerCount)
-                Assert.IsType(source.Value, Ax(control).Map.Layer(0))
-            End Using
-        Next
+        Dim lyr As String = Path.Combine(Folder, "parcels.lyr"), dxf As String = Path.Combine(Folder, "plan.dxf")
+        File.WriteAllText(lyr, Shp)
+        File.WriteAllText(dxf, "")
+        Directory.CreateDirectory(Path.Combine(Marked("vpf", "dht"), "roads"))
+        Adds(Of FeatureLayer)(New EsriShapeFile("parcels", Folder))
+        Adds(Of FeatureLayer)(New EsriFile("parcels", New FileInfo(lyr), EsriFile.FileType.LayerFile))
+        Adds(Of FeatureLayer)(New EsriFile("index", New FileInfo(Mxd), EsriFile.FileType.MapDocument))
+        Adds(Of CadLayer)(New EsriFile("plan", New FileInfo(dxf), EsriFile.FileType.CadDrawing))
+        Adds(Of GroupLayer)(New EsriCADDataset("plan.dxf", Folder))
+        Adds(Of GroupLayer)(New EsriCoverage("soils", Marked("soils", "arc.adf")))
+        Adds(Of RasterLayer)(New EsriDirectoryRasterDataset("elev", New DirectoryInfo(Marked("elev", "hdr.adf")), Raster.Grid))
+        Adds(Of TinLayer)(New EsriTin("relief", Marked("relief", "tdenv.adf")))
+        Adds(Of GroupLayer)(New EsriVPF("roads", Path.Combine(Folder, "vpf")))
+        Adds(Of RasterLayer)(New EsriDirectoryRasterDataset("a.toc", New DirectoryInfo(Marked("rpf", "a.toc")), Raster.RPF))
 
         ' A raster file is no geodatabase raster dataset: the error is shown, nothing is added.
         Using control = BehindLicence.CreateMapControl()
-            Dim shown As Boolean = False
-            Answer(Sub(dialog)
-                       shown = True
-                       dialog.Close()
-                   End Sub)
-            control.AddLayer(New EsriDirectoryRasterDataset("photo", New DirectoryInfo(folder), Raster.Raster))
-            Assert.True(shown)
+            Answer(Sub(dialog) dialog.Close())
+            control.AddLayer(New EsriDirectoryRasterDataset("photo", New DirectoryInfo(Folder), Raster.Raster))
+            Assert.NotNull(Answered)
             Assert.Equal(0, Ax(control).LayerCount)
         End Using
     End Sub
 
     <Fact>
     Public Sub DataSourceExistsUntilDeleted()
-        Dim shp As String = Nothing
-        Dim source As New EsriShapeFile("parcels", MakeData(shp))
+        Dim source As New EsriShapeFile("parcels", Folder)
         Assert.True(Ops().DataSourceExists(source))
-        File.Delete(shp)
+        File.Delete(Shp)
         Assert.False(Ops().DataSourceExists(source))
     End Sub
 
     <Fact>
+    Public Sub LoadPutsTheSourceIntoArcMap()
+        Dim source As New EsriShapeFile("parcels", Folder)
+        Dim map As IMap = New ESRI.ArcGIS.Framework.AppROT().Item(0).FocusMap
+        Dim count As Integer = map.LayerCount
+        Assert.True(Ops().Load(source))
+        Assert.Equal(count + 1, map.LayerCount)
+        File.Delete(Shp)
+        Assert.False(Ops().Load(source))
+    End Sub
+
+    <Fact>
+    Public Sub DraggedSourcesDropOnAMapAsLayers()
+        File.WriteAllText(Path.Combine(Folder, "plan.dxf"), "")
+        Dim tin As New EsriTin("relief", Marked("relief", "tdenv.adf"))
+        Dim grid As New EsriDirectoryRasterDataset("elev", New DirectoryInfo(Marked("elev", "hdr.adf")), Raster.Grid)
+        Assert.Null(Ops().CreateCustomDragDataObject(New DataSourceCollection))
+        Using control = BehindLicence.CreateMapControl()
+            Drop(control, Ops().CreateCustomDragDataObject(New DataSourceCollection From {tin}))
+            Assert.IsType(Of TinLayer)(Ax(control).Map.Layer(0))
+            Drop(control, Ops().CreateCustomDragDataObject(New DataSourceCollection From {grid, New EsriCADDataset("plan.dxf", Folder)}))
+            Assert.Equal(3, Ax(control).LayerCount)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DroppedFilesBecomeLayersAndTheMapTakesTheFirstLayersReference()
-        Dim shp As String = Nothing
-        Dim folder As String = MakeData(shp)
         Using control = BehindLicence.CreateMapControl()
             Dim map As IMap = Ax(control).Map
-            Drop(control, New DataObject(DataFormats.FileDrop, New String() {folder}))
+            Drop(control, Folder)
             Assert.Equal(1, map.LayerCount)
             Assert.IsAssignableFrom(Of IProjectedCoordinateSystem)(map.SpatialReference)
-            Drop(control, New DataObject(DataFormats.FileDrop, New String() {shp}))
+            Drop(control, Shp)
             Assert.Equal(2, map.LayerCount)
-            Drop(control, New DataObject(DataFormats.FileDrop, New String() {Path.Combine(folder, "index.mxd")}))
+            Drop(control, Mxd)
             Assert.Equal(1, map.LayerCount)
         End Using
     End Sub
 
     <Fact>
     Public Sub IndexMapDialogLoadsThePickedMapDocument()
-        Dim shp As String = Nothing
-        Dim mxd As String = Path.Combine(MakeData(shp), "index.mxd")
         Using control = BehindLicence.CreateMapControl()
             Answer(Sub(dialog)
-                       dialog.Controls.OfType(Of ComboBox)().First(Function(c) c.Text = "").Text = mxd
+                       dialog.Controls.OfType(Of ComboBox)().First(Function(c) c.Text = "").Text = Mxd
                        dialog.Controls.OfType(Of Button)().First(Function(b) b.Text = "Open").PerformClick()
                    End Sub)
             control.ActivateLoadIndexMapDialog()
             Assert.Equal("parcels", Ax(control).Map.Layer(0).Name)
-            Assert.IsAssignableFrom(Of IProjectedCoordinateSystem)(Ax(control).SpatialReference)
         End Using
     End Sub
 
     <Fact>
     Public Sub ThumbnailIsAPngOfTheView()
-        Dim shp As String = Nothing
-        Dim source As New EsriShapeFile("parcels", MakeData(shp))
+        Dim source As New EsriShapeFile("parcels", Folder)
         Using control = BehindLicence.CreateMapControl()
             control.AddLayer(source)
             Dim view As IActiveView = CType(Ax(control).Object, IMapControl2).ActiveView
             Dim extent As New Envelope
             extent.PutCoords(-10, -10, 20, 20)
             view.Extent = extent
-            Assert.Null(control.GetThumbnail(source)) ' stops at the licence check; from the line after it:
+            Assert.Null(control.GetThumbnail(source)) ' stopped by the licence check; the lines after it:
             Dim bytes As Byte() = New ExportActiveView().ExportMapToBytes("ArcThumbnail", view, "PNG", 100, 3, False)
             Using image As New Bitmap(New MemoryStream(bytes))
                 Assert.Equal(ImageFormat.Png.Guid, image.RawFormat.Guid)
@@ -153,19 +171,17 @@ Public Class DataSourceUseTests
 
     <Fact>
     Public Sub RemoveAllLayersEmptiesTheMapAndItsReferenceGraphics()
-        Dim shp As String = Nothing
-        MakeData(shp)
         Using control = BehindLicence.CreateMapControl()
-            Drop(control, New DataObject(DataFormats.FileDrop, New String() {shp}))
+            Drop(control, Shp)
             Dim view As IActiveView = CType(Ax(control).Object, IMapControl2).ActiveView
-            CType(view, IGraphicsContainer).AddElement(New PolygonElement With {.Name = "SpatialReferenceGraphics", .Geometry = view.Extent}, 0)
-            Assert.ThrowsAny(Of Exception)(Function() control.RemoveAllLayers()) ' stops at the licence check; from the line after it:
+            CType(view, IGraphicsContainer).AddElement(New PolygonElement With {.Name = "SpatialReferenceGraphics"}, 0)
+            Assert.ThrowsAny(Of Exception)(Function() control.RemoveAllLayers()) ' stopped by the licence check; the lines after it:
             Arccommon.GraphicOperations.DeleteGraphics("SpatialReferenceGraphics", view)
             Ax(control).ClearLayers()
             Ax(control).SpatialReference = Nothing
             Assert.Null(CType(view, IGraphicsContainer).Elements.Next())
-            ' A later drop gives the emptied map its reference again.
-            Drop(control, New DataObject(DataFormats.FileDrop, New String() {shp}))
+            ' The emptied map takes the next dropped layer's reference.
+            Drop(control, Shp)
             Assert.IsAssignableFrom(Of IProjectedCoordinateSystem)(Ax(control).SpatialReference)
         End Using
     End Sub

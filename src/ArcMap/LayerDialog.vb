@@ -28,9 +28,16 @@ Namespace Global.Galrono.Compass.Map.ArcMap.Dialogs
             Dim dialog As New LayerDialog
             dialog.Show(String.Empty)
             If dialog.Datasets Is Nothing Then Return
+            ' A layer file or map document is picked by its path alone.
             For Each picked As DialogDataset In dialog.Datasets
-                For Each layer As ESRI.ArcGIS.Carto.ILayer In Arccommon.Layers.Preview.NameLayers(picked.Dataset.FullName)
-                    mapControl.AddLayer(layer)
+                Dim layers As List(Of ESRI.ArcGIS.Carto.ILayer)
+                If picked.Dataset Is Nothing Then
+                    layers = Arccommon.Layers.Preview.PathLayers(picked.Database)
+                Else
+                    layers = Arccommon.Layers.Preview.NameLayers(picked.Dataset.FullName)
+                End If
+                For index As Integer = layers.Count - 1 To 0 Step -1
+                    mapControl.AddLayer(layers(index))
                 Next
             Next
         End Sub
