@@ -3,9 +3,10 @@
 ' formats, so data is recognised by its files in the plainest form (README): shapefiles, rasters
 ' (Rasters.vb), CAD drawings (.dwg, .dxf, .dgn), SDC files (.sdc), TIN folders (tdenv.adf), grid
 ' folders (hdr.adf), RPF tables of contents (.toc), VPF folders (dht) whose coverages are
-' subfolders, coverage folders (info or .adf), file geodatabase folders (.gdb: shapefiles, feature
-' dataset subfolders, raster files, .rastercatalog subfolders), and layer files and map documents
-' (UTF-8 text, one data-source path a line, relative to the document's folder). It is not the engine.
+' subfolders, coverage folders (.adf files; an info folder is none), file geodatabase folders
+' (.gdb: shapefiles, feature dataset subfolders, raster files, .rastercatalog subfolders), and layer
+' files and map documents (UTF-8 text, one data-source path a line, relative to the document's
+' folder). It is not the engine.
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Geodatabase
@@ -183,7 +184,7 @@ Namespace ESRI.ArcGIS.Carto
         Private Function IsGroup(folder As IO.DirectoryInfo) As Boolean
             Return folder.Extension.ToLowerInvariant() = ".rastercatalog" OrElse
                 folder.Parent IsNot Nothing AndAlso (folder.Parent.Extension.ToLowerInvariant() = ".gdb" OrElse Holds(folder.Parent, "dht")) OrElse
-                folder.GetDirectories("info").Length > 0 OrElse folder.GetFiles("*.adf").Length > 0
+                Not folder.Name.Equals("info", StringComparison.OrdinalIgnoreCase) AndAlso folder.GetFiles("*.adf").Length > 0
         End Function
 
         Private Function IsDataset(folder As IO.DirectoryInfo) As Boolean
