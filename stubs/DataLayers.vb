@@ -209,8 +209,8 @@ Namespace ESRI.ArcGIS.Carto
         End Function
 
         ''' <summary>
-        ''' The layers of a dataset name (Workspaces.vb): a feature dataset or raster catalog gives
-        ''' one group layer named for it. A name made from a workspace name alone is looked up in
+        ''' The layers of a dataset name (Workspaces.vb), named for it: a feature dataset or raster
+        ''' catalog gives one group layer. A name made from a workspace name alone is looked up in
         ''' that workspace, opened again.
         ''' </summary>
         Public Function FromDatasetName(name As DatasetNameClass) As List(Of ILayer)
@@ -219,7 +219,11 @@ Namespace ESRI.ArcGIS.Carto
                 If found Is Nothing Then Throw New ArgumentException("No dataset " & name.Name & " in " & name.WorkspaceName.PathName)
                 Return FromDatasetName(found)
             End If
-            If name.Type <> esriDatasetType.esriDTFeatureDataset AndAlso name.Type <> esriDatasetType.esriDTRasterCatalog Then Return FromPath(name.Path)
+            If name.Type <> esriDatasetType.esriDTFeatureDataset AndAlso name.Type <> esriDatasetType.esriDTRasterCatalog Then
+                Dim layers As List(Of ILayer) = FromPath(name.Path)
+                If layers.Count = 1 Then layers(0).Name = name.Name
+                Return layers
+            End If
             Dim result As New GroupLayer With {.Name = name.Name}
             If IO.Directory.Exists(name.Path) Then result.Layers.AddRange(Members(New IO.DirectoryInfo(name.Path))) Else result.Layers.AddRange(FromPath(name.Path))
             Return New List(Of ILayer) From {result}

@@ -72,7 +72,7 @@ Public Class DataSourceListTests
     End Sub
 
     ' Once the add-data dialog shows: opens the location, picks the named datasets, adds.
-    Private Shared Sub PickWhenShown(ByVal location As String, ParamArray names() As String)
+    Friend Shared Sub PickWhenShown(ByVal location As String, ParamArray names() As String)
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick, Sub()
                                    Dim form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Text = "Add Data")
