@@ -142,7 +142,21 @@ Namespace Global.Galrono.Compass.Map.ArcMap.Dialogs
         ''' Shows the dialog and adds the picked datasets to the map as layers.
         ''' </summary>
         Public Shared Sub AddLayerDialog(ByVal mapControl As ESRI.ArcGIS.Controls.IMapControl2)
-            Throw New NotImplementedException("issue 10")
+            Dim dialog As New LayerDialog
+            dialog.Show(String.Empty)
+            If dialog.Datasets Is Nothing Then Return
+            ' A layer file or map document is picked by its path alone.
+            For Each picked As DialogDataset In dialog.Datasets
+                Dim layers As List(Of ESRI.ArcGIS.Carto.ILayer)
+                If picked.Dataset Is Nothing Then
+                    layers = Arccommon.Layers.Preview.PathLayers(picked.Database)
+                Else
+                    layers = Arccommon.Layers.Preview.NameLayers(picked.Dataset.FullName)
+                End If
+                For index As Integer = layers.Count - 1 To 0 Step -1
+                    mapControl.AddLayer(layers(index))
+                Next
+            Next
         End Sub
 
         Public Class DialogDatasets
