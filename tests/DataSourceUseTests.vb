@@ -93,7 +93,7 @@ Public Class DataSourceUseTests
             control.ActivateAddLayerDialog()
             Assert.Equal("parcels", Ax(control).Map.Layer(0).Name)
             Assert.IsAssignableFrom(Of IProjectedCoordinateSystem)(Ax(control).SpatialReference)
-            Assert.Equal(10, Ax(control).Extent.XMax)
+            Assert.Equal(11, Ax(control).Extent.XMax)
         End Using
     End Sub
 
