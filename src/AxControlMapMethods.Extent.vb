@@ -14,12 +14,11 @@ Partial Public Class AxControlMapMethods
         For index As Integer = 0 To mapControl.LayerCount - 1
             Dim container As IGraphicsContainer = TryCast(mapControl.Layer(index), IGraphicsContainer)
             If container Is Nothing OrElse Not TypeOf container Is IGraphicsLayer Then Continue For
-            Dim elements As IEnumElement = container.Elements
-            elements.Reset()
-            Dim element As IElement = elements.Next
+            container.Reset()
+            Dim element As IElement = container.Next
             While element IsNot Nothing
                 If element.Geometry IsNot Nothing Then extent.Union(element.Geometry.Envelope)
-                element = elements.Next
+                element = container.Next
             End While
         Next
         Return extent

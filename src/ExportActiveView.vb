@@ -20,7 +20,7 @@ Public Class ExportActiveView
     Public Function ExportMapToBytes(ByVal name As String, ByVal activeView As IActiveView, ByVal imageType As String, ByVal resolution As Integer, ByVal resampleRatio As Integer, ByVal clipToGraphicsExtent As Boolean) As Byte()
         Dim map As IMap = activeView.FocusMap
         Dim drawn As New List(Of IGeometry)
-        Dim elements As IEnumElement = CType(map, IGraphicsContainer).Elements
+        Dim elements As IGraphicsContainer = CType(map, IGraphicsContainer)
         elements.Reset()
         Dim element As IElement = elements.Next()
         Do While element IsNot Nothing

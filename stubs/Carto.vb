@@ -103,11 +103,6 @@ Namespace ESRI.ArcGIS.Carto
         Property Symbol As IFillSymbol
     End Interface
 
-    Public Interface IEnumElement
-        Function [Next]() As IElement
-        Sub Reset()
-    End Interface
-
     Public Interface IElementCollection
         ReadOnly Property Count As Integer
         Sub Add(element As IElement, Optional data As Object = Nothing)
@@ -137,28 +132,6 @@ Namespace ESRI.ArcGIS.Carto
         Implements IPolygonElement, IFillShapeElement
 
         Public Property Symbol As IFillSymbol = New SimpleFillSymbolClass Implements IFillShapeElement.Symbol
-    End Class
-
-    ' Enumerates a copy of a list of elements.
-    Public Class EnumElement
-        Implements IEnumElement
-
-        Private ReadOnly Items As List(Of IElement)
-        Private Position As Integer
-
-        Public Sub New(items As IEnumerable(Of IElement))
-            Me.Items = New List(Of IElement)(items)
-        End Sub
-
-        Public Function [Next]() As IElement Implements IEnumElement.Next
-            If Position >= Items.Count Then Return Nothing
-            Position += 1
-            Return Items(Position - 1)
-        End Function
-
-        Public Sub Reset() Implements IEnumElement.Reset
-            Position = 0
-        End Sub
     End Class
 
     Public Class ElementCollectionClass
@@ -215,8 +188,6 @@ Namespace ESRI.ArcGIS.Carto
         Sub ClearSelection()
         Sub MoveLayer(layer As ILayer, toIndex As Integer)
         Sub SelectByShape(shape As IGeometry, env As ISelectionEnvironment, justOne As Boolean)
-        ' Not an ArcObjects member; the plug-in calls it (sets the layer's Visible).
-        Sub ShowHideLayer(layer As ILayer, visible As Boolean)
     End Interface
 
     Public Interface IActiveView
@@ -232,8 +203,9 @@ Namespace ESRI.ArcGIS.Carto
         Sub AddElement(element As IElement, zorder As Integer)
         Sub DeleteElement(element As IElement)
         Sub DeleteAllElements()
-        ' Not an ArcObjects member; the plug-in calls it (the elements, in the order added).
-        ReadOnly Property Elements As IEnumElement
+        ' Walks the elements in the order added: Reset, then Next until Nothing.
+        Sub Reset()
+        Function [Next]() As IElement
     End Interface
 
     Public Delegate Sub IActiveViewEvents_ItemAddedEventHandler(Item As Object)
@@ -300,10 +272,6 @@ Namespace ESRI.ArcGIS.Carto
         Public Sub MoveLayer(layer As ILayer, toIndex As Integer) Implements IMap.MoveLayer
             If Not Layers.Remove(layer) Then Return
             Layers.Insert(Math.Max(0, Math.Min(toIndex, Layers.Count)), layer)
-        End Sub
-
-        Public Sub ShowHideLayer(layer As ILayer, visible As Boolean) Implements IMap.ShowHideLayer
-            layer.Visible = visible
         End Sub
 
         ' Feature selections of every layer, group layers included.
@@ -441,11 +409,17 @@ Namespace ESRI.ArcGIS.Carto
             GraphicElements.Clear()
         End Sub
 
-        Public ReadOnly Property Elements As IEnumElement Implements IGraphicsContainer.Elements
-            Get
-                Return New EnumElement(GraphicElements)
-            End Get
-        End Property
+        Private ElementPosition As Integer
+
+        Public Sub Reset() Implements IGraphicsContainer.Reset
+            ElementPosition = 0
+        End Sub
+
+        Public Function [Next]() As IElement Implements IGraphicsContainer.Next
+            If ElementPosition >= GraphicElements.Count Then Return Nothing
+            ElementPosition += 1
+            Return GraphicElements(ElementPosition - 1)
+        End Function
     End Class
 
 #End Region

@@ -17,7 +17,7 @@ Friend Module BehindLicence
 
         ' New, after LicenseApplication: InitializeComponent, Setup (after its own check), and the rest.
         Run(control, "InitializeComponent")
-        control.Icon = Global.Galrono.Compass.Map.ArcEngine.Resources.GetImageResource("imgArcMap.png")
+        control.Icon = Global.Galrono.Compass.Map.ArcEngine.Resources.GetImageResource(CStr(GetType(Tools.MapControl).GetField("ArcMapImage", BindingFlags.Static Or BindingFlags.NonPublic).GetRawConstantValue()))
         control.Text = "ArcEngine"
         Run(control, "SetupArcMap")
         SetField(control, "WorkspaceConnections", Global.Galrono.Compass.Map.Arccommon.Workspace.SDEConnectionCollection.Connections)

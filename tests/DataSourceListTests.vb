@@ -35,7 +35,7 @@ Public Class DataSourceListTests
             MakeFile(Path.Combine(Folder, marker))
         Next
         Dim sources = List(Folder)
-        Assert.Equal("elev|Raster Dataset|~/elev index.mxd|Map Document|~/index.mxd map.lyr|Layer File|~/map.lyr parcels.shp|Shapefile|~/parcels.shp " &
+        Assert.Equal("elev|Grid Dataset|~/elev index.mxd|Map Document|~/index.mxd map.lyr|Layer File|~/map.lyr parcels.shp|Shapefile|~/parcels.shp " &
                      "plan.dxf|CAD Dataset|~/plan.dxf plan.dxf|CAD Drawing|~/plan.dxf pts.shp|Shapefile|~/pts.shp roads.sdc|SDC Dataset|~/roads.sdc", Listed(sources))
         Assert.Equal({Geometry.Polygon, Geometry.Point}, sources.OfType(Of EsriShapeFile)().OrderBy(Function(s) s.Name).Select(Function(s) s.GeometryType).ToArray())
         Assert.Equal("rivers|Coverage|~/w/cov/rivers", Listed(List("w/cov")))

@@ -77,14 +77,27 @@ Public Class DataSourceUseTests
         Adds(Of GroupLayer)(New EsriFeatureDataset("network", gdb))
         Adds(Of RasterLayer)(New EsriRasterDataset("elev", gdb))
         Adds(Of GroupLayer)(New EsriRasterCatalog("scans", gdb))
-        ' A raster file is no geodatabase raster dataset: the error is shown, nothing added.
+        ' A source that is not the kind its format names: the error is shown, nothing added.
         Using control = BehindLicence.CreateMapControl()
             Answer(Sub(dialog) dialog.Close())
-            control.AddLayer(New EsriDirectoryRasterDataset("photo", New DirectoryInfo(Folder), Raster.Raster))
+            control.AddLayer(New NotAFile)
             Assert.NotNull(Answered)
             Assert.Equal(0, Ax(control).LayerCount)
         End Using
     End Sub
+
+    ' Names the shapefile format but is no file.
+    Private Class NotAFile
+        Inherits DataSource
+        Public Sub New()
+            MyBase.New("photo")
+        End Sub
+        Public Overrides ReadOnly Property FormatName As String
+            Get
+                Return "ESRI Shapefile"
+            End Get
+        End Property
+    End Class
 
     <Fact>
     Public Sub AddLayerDialogAddsPicksAndTheMapTakesTheTopLayersReference()

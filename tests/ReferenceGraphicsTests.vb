@@ -32,7 +32,9 @@ Public Class ReferenceGraphicsTests
     End Sub
 
     Private Shared Iterator Function Graphics(ax As AxMapControl) As IEnumerable(Of IElement)
-        Dim elements = CType(ax.Map, IGraphicsContainer).Elements, e = elements.Next()
+        Dim elements = CType(ax.Map, IGraphicsContainer)
+        elements.Reset()
+        Dim e = elements.Next()
         Do Until e Is Nothing
             Yield e
             e = elements.Next()

@@ -97,28 +97,29 @@ Public Class SelectionTests
             ax.AddLayer(layers(1))
             ax.AddLayer(New Group With {.Name = "group", .Members = {layers(0)}})
 
-            ' Built as ActivateLayerManagerDialog does, shown without waiting.
-            Using view As New LayerManagement
-                Dim controler As New LayerManagementControler(view, CType(ax.Object, IMapControl2))
-                view.Show()
-                Dim nodes = view.Treeview.Nodes
-                Dim leaves = {nodes(0).Nodes(0), nodes(1), nodes(2)}
-                Assert.Equal(3, nodes.Count)
-                Assert.Equal({"group", "wells", "roads", "fields"}, {nodes(0).Text, leaves(0).Text, leaves(1).Text, leaves(2).Text})
-                Assert.Equal({True, False, True}, leaves.Select(Function(n) n.Checked))
-                Dim apply = CType(view.AcceptButton, Button)
-                Assert.False(apply.Enabled)
-
-                For Each [select] In {False, True}
-                    view.SelectionMenu.Items(If([select], 0, 1)).PerformClick()
-                    Assert.True(apply.Enabled)
-                    Assert.All(leaves, Sub(n) Assert.Equal([select], n.Checked))
-                    Assert.False(CType(layers(1), IFeatureLayer).Selectable)
-                    apply.PerformClick()
-                    Assert.False(apply.Enabled)
-                    Assert.All(layers.Take(3), Sub(l) Assert.Equal([select], CType(l, IFeatureLayer).Selectable))
-                Next
-            End Using
+            ' The modal dialog is read and driven from a timer while ActivateLayerManagerDialog waits.
+            Dim seen As New List(Of String)
+            Dim timer As New Timer With {.Interval = 50}
+            AddHandler timer.Tick, Sub()
+                                       Dim view = Application.OpenForms.OfType(Of LayerManagement)().FirstOrDefault()
+                                       If view Is Nothing Then Return
+                                       timer.Dispose()
+                                       Dim nodes = view.Treeview.Nodes
+                                       Dim leaves = {nodes(0).Nodes(0), nodes(1), nodes(2)}
+                                       Dim apply = CType(view.AcceptButton, Button)
+                                       seen.Add(nodes.Count & " " & String.Join(",", nodes(0).Text, leaves(0).Text, leaves(1).Text, leaves(2).Text))
+                                       seen.Add(String.Join(",", leaves.Select(Function(n) n.Checked)) & " " & apply.Enabled)
+                                       For Each [select] In {False, True}
+                                           view.SelectionMenu.Items(If([select], 0, 1)).PerformClick()
+                                           seen.Add(leaves.All(Function(n) n.Checked = [select]) & " " & apply.Enabled & " " & CType(layers(1), IFeatureLayer).Selectable)
+                                           apply.PerformClick()
+                                           seen.Add(apply.Enabled & " " & layers.Take(3).All(Function(l) CType(l, IFeatureLayer).Selectable = [select]))
+                                       Next
+                                       CType(view.CancelButton, Button).PerformClick()
+                                   End Sub
+            timer.Start()
+            control.ActivateLayerManagerDialog()
+            Assert.Equal({"3 group,wells,roads,fields", "True,False,True False", "True True False", "False True", "True True False", "False True"}, seen)
         End Using
     End Sub
 

@@ -26,7 +26,7 @@ Namespace Global.Galrono.Compass.Map.Arccommon
             Dim graphicsContainer As IGraphicsContainer = CType(activeView.FocusMap, IGraphicsContainer)
             Dim tagged As New List(Of IElement)
 
-            Dim elements As IEnumElement = graphicsContainer.Elements
+            Dim elements As IGraphicsContainer = graphicsContainer
             elements.Reset()
             Dim element As IElement = elements.Next()
             Do While element IsNot Nothing

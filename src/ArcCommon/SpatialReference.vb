@@ -25,7 +25,7 @@ Namespace Global.Galrono.Compass.Map.Arccommon.SpatialReference
         ''' </summary>
         Public Function SpatialReferences(ByVal tag As String, ByVal map As IMap, ByVal type As Graphics, ByVal selected As Boolean) As IElementCollection
             Dim found As IElementCollection = New ElementCollectionClass
-            Dim elements As IEnumElement = CType(map, IGraphicsContainer).Elements
+            Dim elements As IGraphicsContainer = CType(map, IGraphicsContainer)
             elements.Reset()
             Dim element As IElement = elements.Next()
             Do While element IsNot Nothing

@@ -270,13 +270,12 @@ Namespace Global.Galrono.Compass.BusinessLayer.DataSources.FileSystem.Esri
 
         Public Overrides ReadOnly Property FormatName As String
             Get
+                ' A raster in a folder of its own is a grid, unless it is an RPF (CIB) product.
                 Select Case _rasterFormat
-                    Case EsriRasterFormatType.Grid
-                        Return "ESRI Grid Dataset"
-                    Case EsriRasterFormatType.RPF
+                    Case EsriRasterFormatType.RPF, EsriRasterFormatType.Cib
                         Return "ESRI RPF Dataset"
                     Case Else
-                        Return "ESRI Raster Dataset"
+                        Return "ESRI Grid Dataset"
                 End Select
             End Get
         End Property

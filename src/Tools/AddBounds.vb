@@ -16,11 +16,6 @@ Namespace Tools
 
 #Region "Overloads"
 
-        Public Overrides Sub OnCreate(ByVal hook As Object)
-            MyBase.OnCreate(hook)
-            Me.MapControl = DirectCast(hook, ESRI.ArcGIS.Controls.IMapControl2)
-        End Sub
-
         ''' <summary>
         ''' On click
         ''' 1)deletegraphics selection graphics

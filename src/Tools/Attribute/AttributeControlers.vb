@@ -126,13 +126,13 @@ Public Class AttributeControlers
     ''' <remarks></remarks>
     Private Shared Sub DeleteAllGraphics(ByVal map As ESRI.ArcGIS.Carto.IMap)
         Dim graphicsContainer As IGraphicsContainer
-        Dim enumerator As IEnumElement
+        Dim enumerator As IGraphicsContainer
         Dim element As ESRI.ArcGIS.Carto.IElement
 
         graphicsContainer = TryCast(map, IGraphicsContainer)
         ' Graphics are removed before the enumeration, so the loop walks only what remains.
         graphicsContainer.DeleteAllElements()
-        enumerator = graphicsContainer.Elements
+        enumerator = graphicsContainer
 
         ' reset the enumerator.
         enumerator.Reset()

@@ -128,7 +128,7 @@ Namespace Tools.Attribute
             Try
                 If Not map Is Nothing Then
                     ' A Nothing map does nothing. Otherwise the layer is made visible.
-                    map.ShowHideLayer(layer, True)
+                    layer.Visible = True
                 End If
             Catch ex As Exception
                 Throw ex
