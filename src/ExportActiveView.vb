@@ -107,14 +107,17 @@ Public Class ExportActiveView
                 For index As Integer = group.Count - 1 To 0 Step -1
                     DrawLayer(group.Layer(index), reference)
                 Next
-            ElseIf TypeOf layer Is IFeatureLayer AndAlso TypeOf CType(layer, IFeatureLayer).FeatureClass Is ShapefileFeatureClass Then
-                Dim featureClass As ShapefileFeatureClass = CType(CType(layer, IFeatureLayer).FeatureClass, ShapefileFeatureClass)
-                For Each feature In featureClass.Features
-                    If feature.Geometry Is Nothing OrElse feature.Geometry.IsEmpty Then Continue For
-                    Dim shape As IGeometry = GeometryConversion.FromNts(feature.Geometry, featureClass.SpatialReference)
-                    If reference IsNot Nothing Then shape.Project(reference)
-                    DrawShape(shape, Pens.Black, Brushes.LightGray)
-                Next
+            ElseIf TypeOf layer Is IFeatureLayer Then
+                Dim cursor As IFeatureCursor = CType(layer, IFeatureLayer).Search(Nothing, False)
+                Dim feature As IFeature = cursor.NextFeature()
+                Do While feature IsNot Nothing
+                    Dim shape As IGeometry = feature.Shape
+                    If shape IsNot Nothing AndAlso Not shape.IsEmpty Then
+                        If reference IsNot Nothing Then shape.Project(reference)
+                        DrawShape(shape, Pens.Black, Brushes.LightGray)
+                    End If
+                    feature = cursor.NextFeature()
+                Loop
             End If
         End Sub
 

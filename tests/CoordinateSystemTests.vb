@@ -73,24 +73,34 @@ Public Class CoordinateSystemTests
     <Fact>
     Public Sub MouseMoveSetsTheReadout()
         Using utm = MapOf(True), wgs = MapOf(False)
+            Dim readouts As New List(Of String)
+            AddHandler utm.CoordinateReadoutChanged, Sub(sender, readout) readouts.Add(readout)
+            AddHandler wgs.CoordinateReadoutChanged, Sub(sender, readout) readouts.Add(readout)
             ' The top left corner of the view.
             BehindLicence.Run(Ax(utm), "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, 0, 0, 0))
-            Assert.Equal("499000, 5011000 Meters", utm.CoordinateReadout)
             BehindLicence.Run(Ax(wgs), "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, 0, 0, 0))
-            Assert.Equal("14.9, 46.1", wgs.CoordinateReadout)
+            Assert.Equal({"499000, 5011000 Meters", "14.9, 46.1"}, readouts)
         End Using
     End Sub
 
     <Fact>
     Public Sub ProjectionDialogChangesTheMapsReference()
         Using utm = MapOf(True)
-            Using dialog As New ProjectionManagerDialog(CType(Ax(utm).Object, IMapControl2))
-                dialog.Show()
-                Dim list = dialog.Controls.OfType(Of ListBox)().Single()
-                Assert.Equal("WGS 84 / UTM zone 33N", list.SelectedItem)
-                list.SelectedItem = "WGS 84"
-                dialog.AcceptButton.PerformClick()
-            End Using
+            ' The modal dialog is answered from a timer while ActivateProjectionManagerDialog waits.
+            Dim preselected As Object = Nothing
+            Dim timer As New Timer With {.Interval = 50}
+            AddHandler timer.Tick, Sub()
+                                       Dim dialog = Application.OpenForms.OfType(Of ProjectionManagerDialog)().FirstOrDefault()
+                                       If dialog Is Nothing Then Return
+                                       timer.Dispose()
+                                       Dim list = dialog.Controls.OfType(Of ListBox)().Single()
+                                       preselected = list.SelectedItem
+                                       list.SelectedItem = "WGS 84"
+                                       dialog.AcceptButton.PerformClick()
+                                   End Sub
+            timer.Start()
+            utm.ActivateProjectionManagerDialog()
+            Assert.Equal("WGS 84 / UTM zone 33N", preselected)
             Assert.Equal("WGS 84", utm.ProjectionName)
             Assert.False(utm.IsProjected)
             ' The view stays on the same area, now in degrees.

@@ -38,6 +38,7 @@ Public Class DataSourceListTests
         Assert.Equal("elev|Grid Dataset|~/elev index.mxd|Map Document|~/index.mxd map.lyr|Layer File|~/map.lyr parcels.shp|Shapefile|~/parcels.shp " &
                      "plan.dxf|CAD Dataset|~/plan.dxf plan.dxf|CAD Drawing|~/plan.dxf pts.shp|Shapefile|~/pts.shp roads.sdc|SDC Dataset|~/roads.sdc", Listed(sources))
         Assert.Equal({Geometry.Polygon, Geometry.Point}, sources.OfType(Of EsriShapeFile)().OrderBy(Function(s) s.Name).Select(Function(s) s.GeometryType).ToArray())
+        Assert.All(sources.OfType(Of EsriShapeFile)(), Sub(s) Assert.Equal(SpatialDatabase.Types.EsriFeatureType.FeatureTypes.Simple, s.FeatureType))
         Assert.Equal("rivers|Coverage|~/w/cov/rivers", Listed(List("w/cov")))
         Assert.Equal("surf|TIN Dataset|~/w/surf", Listed(List("w/surf")))
         Assert.Equal("trans|VPF Dataset|~/w/vmap", Listed(List("w/vmap")))

@@ -188,9 +188,14 @@ Public Class DataSourceUseTests
     Public Sub RemoveAllLayersEmptiesTheMapWhichTakesTheNextLayersReference()
         Using control = BehindLicence.CreateMapControl()
             Drop(control, Shp)
+            control.ActivateDrawDatasetBounds()
+            Assert.True(control.HasSpatialReference)
             Assert.ThrowsAny(Of Exception)(Function() control.RemoveAllLayers()) ' stopped by the licence check; the lines after it:
+            Global.Galrono.Compass.Map.Arccommon.GraphicOperations.DeleteGraphics("SpatialReferenceGraphics", CType(Ax(control).Object, IMapControl2).ActiveView)
             Ax(control).ClearLayers()
             Ax(control).SpatialReference = Nothing
+            Assert.Equal(0, Ax(control).LayerCount)
+            Assert.False(control.HasSpatialReference)
             Drop(control, Shp)
             Assert.IsAssignableFrom(Of IProjectedCoordinateSystem)(Ax(control).SpatialReference)
         End Using

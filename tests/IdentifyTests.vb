@@ -70,9 +70,9 @@ Public Class IdentifyTests
                         Assert.IsType(Of Global.Galrono.Compass.Map.ArcMap.Tools.Identify)(ax.CurrentTool)
                     Else
                         Assert.Equal("Galrono.Compass.Map.ArcEngine.Tools.IdentifyTool", ax.CurrentTool.GetType().FullName)
-                        ' The tool's FlashShape handler passes the flash on to the map.
-                        Assert.Contains(FlashHandlers(), Function(d) d.Target Is ax.CurrentTool)
                     End If
+                    ' The tool's FlashShape handler passes the flash on to the map.
+                    Assert.Contains(FlashHandlers(), Function(d) d.Target Is ax.CurrentTool)
                     flashed.Clear()
 
                     Assert.Equal({"sites:name0", "parcels:name0", "NAME=name0"}, Click(control, 25, 75))

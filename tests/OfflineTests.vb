@@ -105,6 +105,10 @@ Public Class OfflineTests
         Assert.Equal({"roads.shp", "city.gdb/pts"}, File.ReadAllLines(Out("map.lyr")))
         Assert.True(File.Exists(Out("roads.dbf")))
         Assert.True(File.Exists(Out("city.gdb", "pts.shp")))
+
+        MakeFile(Path.Combine(Folder, "index.mxd"), "roads.shp")
+        Assert.Equal("~/index.mxd", Copied(New EsriFile("index.mxd", New FileInfo(Path.Combine(Folder, "index.mxd")), EsriFile.FileType.MapDocument)))
+        Assert.Equal({"roads.shp"}, File.ReadAllLines(Out("index.mxd")))
     End Sub
 
     Private Shared Function Area(ByVal xMin As Double, ByVal yMin As Double, ByVal xMax As Double, ByVal yMax As Double) As Spatial.GeometryCollection

@@ -43,7 +43,7 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Conversion
         ''' WGS 84, which the extents are in when inWGS84 is set. A map of unknown system takes them
         ''' as they are.
         ''' </summary>
-        Private Shared Function Wgs84() As ISpatialReference
+        Friend Shared Function Wgs84() As ISpatialReference
             Dim factory As ISpatialReferenceFactory = New SpatialReferenceEnvironment
             Return factory.CreateGeographicCoordinateSystem(esriSRGeoCSType.esriSRGeoCS_WGS1984)
         End Function

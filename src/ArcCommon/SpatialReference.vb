@@ -145,7 +145,7 @@ Namespace Global.Galrono.Compass.Map.Arccommon.SpatialReference
                 Return
             End If
 
-            Dim wgs84 As ISpatialReference = SpatialReferences.Wgs84()
+            Dim wgs84 As ISpatialReference = Conversion.Extents.Wgs84()
             Dim result As New CompassSpatial.Geometry(kind)
             For Each vertex As IPoint In vertices
                 Dim copy As IPoint = New ESRI.ArcGIS.Geometry.Point
@@ -188,7 +188,7 @@ Namespace Global.Galrono.Compass.Map.Arccommon.SpatialReference
                 Dim shape As IGeometry = ToShape(geometry)
                 If shape Is Nothing Then Continue For
                 If inWGS84 Then
-                    shape.SpatialReference = SpatialReferences.Wgs84()
+                    shape.SpatialReference = Conversion.Extents.Wgs84()
                     shape.Project(mapControl.SpatialReference)
                 Else
                     shape.SpatialReference = mapControl.SpatialReference

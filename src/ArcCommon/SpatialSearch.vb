@@ -28,6 +28,7 @@ Namespace Global.Galrono.Compass.Map.Arccommon.SpatialSearch
         End Sub
 
         Public Function Meets(ByVal shape As ESRI.ArcGIS.Geometry.IGeometry, ByVal area As ESRI.ArcGIS.Geometry.IGeometry) As Boolean Implements IGeoDatabaseSearch.Meets
+            If Workspace Is Nothing Then Throw New InvalidOperationException("The database " & Database & " on " & Server & " could not be opened.")
             Return Not CType(shape, IRelationalOperator).Disjoint(area)
         End Function
     End Class

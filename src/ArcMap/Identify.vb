@@ -16,6 +16,19 @@ Namespace Global.Galrono.Compass.Map.ArcMap.Tools
         Public Overrides Sub OnCreate(ByVal hook As Object)
             MyBase.OnCreate(hook)
             Me.MapControl = DirectCast(hook, ESRI.ArcGIS.Controls.IMapControl2)
+            AddHandler Global.Galrono.Compass.Map.ArcEngine.Tools.Attribute.SelectSites.FlashShape, AddressOf FlashShape
+        End Sub
+
+        Public Overrides Function Deactivate() As Boolean
+            RemoveHandler Global.Galrono.Compass.Map.ArcEngine.Tools.Attribute.SelectSites.FlashShape, AddressOf FlashShape
+            Return MyBase.Deactivate
+        End Function
+
+        ''' <summary>
+        ''' Flashes a shape the identify found on the map.
+        ''' </summary>
+        Private Sub FlashShape(ByVal shape As ESRI.ArcGIS.Geometry.IGeometry)
+            Me.MapControl.FlashShape(shape, 3, 300, System.Reflection.Missing.Value)
         End Sub
 
         ''' <summary>

@@ -14,8 +14,6 @@ Namespace Global.Galrono.Compass.Map
         ''' </summary>
         Public Event CoordinateReadoutChanged(ByVal sender As Object, ByVal readout As String)
 
-        Private CoordinateReadoutValue As String = String.Empty
-
         Public Sub New()
             MyBase.New()
         End Sub
@@ -26,15 +24,6 @@ Namespace Global.Galrono.Compass.Map
         Public Property Icon() As System.Drawing.Image
 
         ''' <summary>
-        ''' The coordinates under the mouse, as last set by the plug-in.
-        ''' </summary>
-        Public ReadOnly Property CoordinateReadout() As String
-            Get
-                Return CoordinateReadoutValue
-            End Get
-        End Property
-
-        ''' <summary>
         ''' Shows the map coordinates under the mouse to the host. Projected coordinates carry their
         ''' unit; unprojected ones none.
         ''' </summary>
@@ -43,7 +32,6 @@ Namespace Global.Galrono.Compass.Map
             If coordinateSystem = CoordinateSystemType.Projected Then
                 readout &= " " & units.ToString()
             End If
-            CoordinateReadoutValue = readout
             RaiseEvent CoordinateReadoutChanged(Me, readout)
         End Sub
 
