@@ -78,13 +78,6 @@ Namespace ESRI.ArcGIS.Geometry
     Public Module SpatialReferences
 
         ''' <summary>
-        ''' WGS 84, the geographic system the application's own geometry is kept in.
-        ''' </summary>
-        Public Function Wgs84() As ISpatialReference
-            Return New GeographicCoordinateSystemClass(GeographicCoordinateSystem.WGS84)
-        End Function
-
-        ''' <summary>
         ''' The system a WKT text describes; an unknown system for an empty text.
         ''' </summary>
         Public Function FromWkt(wkt As String) As ISpatialReference
