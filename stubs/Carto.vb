@@ -258,7 +258,12 @@ Namespace ESRI.ArcGIS.Carto
             InsertLayer(layer, 0)
         End Sub
 
+        ' The first layer of an empty map gives the map its spatial reference and the view its extent.
         Friend Sub InsertLayer(layer As ILayer, index As Integer)
+            If Layers.Count = 0 AndAlso TypeOf layer Is IGeoDataset Then
+                SpatialReference = CType(layer, IGeoDataset).SpatialReference
+                Extent = CType(layer, IGeoDataset).Extent
+            End If
             Layers.Insert(Math.Max(0, Math.Min(index, Layers.Count)), layer)
             mFullExtent = Nothing
             RaiseEvent ItemAdded(layer)

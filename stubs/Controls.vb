@@ -537,16 +537,11 @@ Namespace ESRI.ArcGIS.Controls
             MyBase.OnResize(e)
         End Sub
 
-        ' The map shows the current tool's cursor (a handle); a tool whose cursor fails shows the
-        ' default one, as when the engine's call to it fails.
+        ' The map shows the current tool's cursor (a handle); a tool whose cursor fails throws.
         Private Sub ShowToolCursor()
             If CurrentTool Is Nothing Then Return
-            Try
-                Dim handle As Integer = CurrentTool.Cursor
-                If handle <> 0 AndAlso Cursor.Handle.ToInt32() <> handle Then Cursor = New Cursor(New IntPtr(handle))
-            Catch ex As NullReferenceException
-                Cursor = Cursors.Default
-            End Try
+            Dim handle As Integer = CurrentTool.Cursor
+            If handle <> 0 AndAlso Cursor.Handle.ToInt32() <> handle Then Cursor = New Cursor(New IntPtr(handle))
         End Sub
 
         Protected Overrides Sub OnMouseDown(e As MouseEventArgs)

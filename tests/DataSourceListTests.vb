@@ -58,6 +58,8 @@ Public Class DataSourceListTests
         Dim city = MakeGeodatabase(Folder, "city")
         Assert.Equal("pts|Shapefile|~/city.gdb/pts.shp", Listed(ArcMapDatasets.GetDatasets(New ShapefileWorkspaceFactoryClass().OpenFromFile(city, 0).Datasets(esriDatasetType.esriDTAny))))
         Assert.Equal(Gdb, Listed(ArcMapDatasets.GetDatasets(New FileGDBWorkspaceFactoryClass().OpenFromFile(city, 0).Datasets(esriDatasetType.esriDTAny))))
+        MakeFile(Path.Combine(Folder, "plan.dxf"))
+        Assert.Equal("plan.dxf|CAD Dataset|~/plan.dxf plan.dxf|CAD Drawing|~/plan.dxf", Listed(ArcMapDatasets.GetDatasets(New CadWorkspaceFactoryClass().OpenFromFile(Folder, 0).Datasets(esriDatasetType.esriDTAny))))
     End Sub
 
     <Fact>

@@ -116,6 +116,13 @@ Public Class DataSourceUseTests
         Assert.True(Ops.DataSourceExists(source))
         File.Delete(Shp)
         Assert.False(Ops.DataSourceExists(source))
+        ' A geodatabase that is not there holds nothing; the server's refusal is shown.
+        For Each gone In {New EsriGeodatabaseConnection(New DirectoryInfo(Path.Combine(Folder, "gone.gdb"))), New EsriGeodatabaseConnection(New FileInfo(Path.Combine(Folder, "gone.mdb")))}
+            Assert.False(Ops.DataSourceExists(New EsriFeatureClass("pts", gone, 0, 0)))
+        Next
+        Answer(Sub(dialog) dialog.Close())
+        Assert.False(Ops.DataSourceExists(New EsriFeatureClass("pts", New EsriGeodatabaseConnection("mapserver", "", Guid.NewGuid().ToString("N"), "gis", "", ""), 0, 0)))
+        Assert.NotNull(Answered)
     End Sub
 
     <Fact>
@@ -164,6 +171,16 @@ Public Class DataSourceUseTests
                    End Sub)
             control.ActivateLoadIndexMapDialog()
             Assert.Equal("parcels", Ax(control).Map.Layer(0).Name)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FirstLayerGivesAnEmptyMapItsReferenceAndExtent()
+        Using control = BehindLicence.CreateMapControl()
+            control.AddLayer(New EsriShapeFile("parcels", Folder))
+            Assert.IsAssignableFrom(Of IProjectedCoordinateSystem)(Ax(control).SpatialReference)
+            Dim view = Ax(control).Extent
+            Assert.Equal({0.0, 0, 10, 10}, {view.XMin, view.YMin, view.XMax, view.YMax})
         End Using
     End Sub
 

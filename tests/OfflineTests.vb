@@ -109,6 +109,12 @@ Public Class OfflineTests
         MakeFile(Path.Combine(Folder, "index.mxd"), "roads.shp")
         Assert.Equal("~/index.mxd", Copied(New EsriFile("index.mxd", New FileInfo(Path.Combine(Folder, "index.mxd")), EsriFile.FileType.MapDocument)))
         Assert.Equal({"roads.shp"}, File.ReadAllLines(Out("index.mxd")))
+
+        ' A raster that is a file, listed in its folder, goes with the files that share its name.
+        MakeFile(Path.Combine(Folder, "photos", "photo.tfw"))
+        MakeFile(Path.Combine(Folder, "photos", "photo.tif"))
+        Assert.Equal("~/photo.tif", Copied(CType(Operations.SelectDataSources(New DirectoryInfo(Path.Combine(Folder, "photos"))).Single(), IDataSource)))
+        Assert.True(File.Exists(Out("photo.tfw")))
     End Sub
 
     Private Shared Function Area(ByVal xMin As Double, ByVal yMin As Double, ByVal xMax As Double, ByVal yMax As Double) As Spatial.GeometryCollection

@@ -100,7 +100,7 @@ Public Class ReferenceGraphicsTests
             reference.GeometryCollection.Add(New Spatial.Geometry(Spatial.SpatialReferenceType.Ring))
             reference.GeometryCollection(0).CoordinateCollection.AddRange({New Spatial.Coordinate(15, 45.1), New Spatial.Coordinate(15.1, 45.1), New Spatial.Coordinate(15.1, 45.2)})
 
-            control.SetSpatialReference(reference)
+            Assert.True(control.SetSpatialReference(reference))
             Dim drawn = Graphics(ax).Single()
             Assert.Equal("SpatialReferenceGraphics", CType(drawn, IElementProperties).Name)
             Assert.True(control.HasSpatialReference)
@@ -108,6 +108,12 @@ Public Class ReferenceGraphicsTests
             Assert.Equal({15.1, 45.2}, {Math.Round(back.X, 6), Math.Round(back.Y, 6)})
             Dim inMap = References(ax, False).Single().CoordinateCollection(0)
             Assert.Equal({500000.0, 4994059}, {Math.Round(inMap.X), Math.Round(inMap.Y)})
+
+            ' Given in map units, drawn where they are.
+            reference.GeometryCollection(0).CoordinateCollection(0) = New Spatial.Coordinate(505000, 5005000)
+            Assert.True(control.SetSpatialReference(reference, False))
+            inMap = References(ax, False).Single().CoordinateCollection(0)
+            Assert.Equal({505000.0, 5005000}, {Math.Round(inMap.X), Math.Round(inMap.Y)})
         End Using
     End Sub
 

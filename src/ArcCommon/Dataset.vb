@@ -15,8 +15,9 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Dataset
             Return workspace.DatasetNames(esriDatasetType.esriDTAny)
         End Function
 
-        ''' <summary>Whether the workspace holds a dataset of the name and type, also inside its feature datasets.</summary>
+        ''' <summary>Whether the workspace holds a dataset of the name and type, also inside its feature datasets; a workspace that could not be opened (Nothing) holds none.</summary>
         Public Shared Function DatasetExists(ByVal workspace As IWorkspace, ByVal name As String, ByVal datasetType As esriDatasetType) As Boolean
+            If workspace Is Nothing Then Return False
             Return CType(workspace, IWorkspace2).NameExists(datasetType, name)
         End Function
     End Class

@@ -34,9 +34,13 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Offline
             outPath = CopyFile(file, Destination)
         End Sub
 
-        ''' <summary>A grid folder, with the info folder of its workspace.</summary>
+        ''' <summary>A grid folder, with the info folder of its workspace; a raster that is a file, with the files beside it that share its name.</summary>
         Public Sub Grid(ByVal directory As DirectoryInfo, ByRef outPath As String)
-            outPath = CopyArcInfoFolder(directory, Destination)
+            If System.IO.File.Exists(directory.FullName) Then
+                outPath = CopyFile(New FileInfo(directory.FullName), Destination)
+            Else
+                outPath = CopyArcInfoFolder(directory, Destination)
+            End If
         End Sub
 
         Public Sub TinDirectory(ByVal directory As DirectoryInfo, ByRef outPath As String)

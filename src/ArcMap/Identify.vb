@@ -13,6 +13,10 @@ Namespace Global.Galrono.Compass.Map.ArcMap.Tools
             End Get
         End Property
 
+        Public Sub New()
+            Me.ActionCursor = New System.Windows.Forms.Cursor(Me.GetType().Assembly.GetManifestResourceStream("Galrono.Compass.Map.ArcEngine.Identify.cur"))
+        End Sub
+
         Public Overrides Sub OnCreate(ByVal hook As Object)
             MyBase.OnCreate(hook)
             Me.MapControl = DirectCast(hook, ESRI.ArcGIS.Controls.IMapControl2)

@@ -218,7 +218,7 @@ Namespace Global.Galrono.Compass.BusinessLayer.DataSources.FileSystem.Esri
         Private ReadOnly _fileType As FileType
 
         Public Sub New(ByVal name As String, ByVal file As FileInfo, ByVal type As FileType)
-            MyBase.New(name, file.FullName)
+            MyBase.New(name, DatasetPath(name, file.FullName))
             _fileType = type
         End Sub
 

@@ -434,6 +434,7 @@ Partial Public Class MapControl : Inherits Map.MapControl
     .Refresh()
 
     End With
+    Return True
   End Function
 
 
@@ -499,12 +500,13 @@ Partial Public Class MapControl : Inherits Map.MapControl
     Dim refresh As BusinessLayer.Spatial.IGeometry = Nothing
     GraphicOperations.DeleteGraphics("SpatialReferenceGraphics", Me.ArcMapControl.ActiveView)
 
-    Arccommon.SpatialReference.DisplaySpatialReference.Display(spatialReference, Me.ArcMapControl, "SpatialReferenceGraphics", True)
+    Arccommon.SpatialReference.DisplaySpatialReference.Display(spatialReference, Me.ArcMapControl, "SpatialReferenceGraphics", FromWGS84)
 
     If Arccommon.SpatialReference.DisplaySpatialReference.RefreshGeometry IsNot Nothing Then
       Me.ArcMapControl.ActiveView.PartialRefresh(esriViewDrawPhase.esriViewGraphics, Nothing, Arccommon.SpatialReference.DisplaySpatialReference.RefreshGeometry.Envelope)
     End If
 
+    Return True
   End Function
 
   Public Overrides Function GetSpatialSearch(Optional ByVal InWGS84 As Boolean = True) As BusinessLayer.Spatial.Search
