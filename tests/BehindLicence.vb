@@ -1,5 +1,6 @@
 Imports System.Reflection
 Imports System.Runtime.Serialization
+Imports System.Windows.Forms
 
 ''' <summary>
 ''' Builds the plug-in's map control behind the licence check: the constructor is not run (it stops
@@ -39,6 +40,19 @@ Friend Module BehindLicence
 
     Friend Sub SetField(ByVal target As Object, ByVal name As String, ByVal value As Object)
         target.GetType().GetField(name, Instance).SetValue(target, value)
+    End Sub
+
+    ' Hands the form of type T (that fits, when given) to reply once it shows, from a timer, while
+    ' the code under test waits on it.
+    Friend Sub WhenShown(Of T As Form)(ByVal reply As Action(Of T), Optional ByVal fits As Func(Of T, Boolean) = Nothing)
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick, Sub()
+                                   Dim form = Application.OpenForms.OfType(Of T)().LastOrDefault(Function(f) fits Is Nothing OrElse fits(f))
+                                   If form Is Nothing Then Return
+                                   timer.Dispose()
+                                   reply(form)
+                               End Sub
+        timer.Start()
     End Sub
 
 End Module

@@ -88,17 +88,12 @@ Public Class CoordinateSystemTests
         Using utm = MapOf(True)
             ' The modal dialog is answered from a timer while ActivateProjectionManagerDialog waits.
             Dim preselected As Object = Nothing
-            Dim timer As New Timer With {.Interval = 50}
-            AddHandler timer.Tick, Sub()
-                                       Dim dialog = Application.OpenForms.OfType(Of ProjectionManagerDialog)().FirstOrDefault()
-                                       If dialog Is Nothing Then Return
-                                       timer.Dispose()
+            WhenShown(Of ProjectionManagerDialog)(Sub(dialog)
                                        Dim list = dialog.Controls.OfType(Of ListBox)().Single()
                                        preselected = list.SelectedItem
                                        list.SelectedItem = "WGS 84"
                                        dialog.AcceptButton.PerformClick()
-                                   End Sub
-            timer.Start()
+                                   End Sub)
             utm.ActivateProjectionManagerDialog()
             Assert.Equal("WGS 84 / UTM zone 33N", preselected)
             Assert.Equal("WGS 84", utm.ProjectionName)

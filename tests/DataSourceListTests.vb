@@ -76,11 +76,7 @@ Public Class DataSourceListTests
 
     ' Once the add-data dialog shows: opens the location, picks the named datasets, adds.
     Friend Shared Sub PickWhenShown(ByVal location As String, ParamArray names() As String)
-        Dim timer As New Timer With {.Interval = 50}
-        AddHandler timer.Tick, Sub()
-                                   Dim form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Text = "Add Data")
-                                   If form Is Nothing Then Return
-                                   timer.Dispose()
+        WhenShown(Of Form)(Sub(form)
                                    Dim find = Function(name As String) form.Controls.Find(name, True)(0)
                                    find("Location").Text = location
                                    CType(find("Open"), Button).PerformClick()
@@ -89,8 +85,7 @@ Public Class DataSourceListTests
                                        list.SetSelected(i, names.Any(Function(n) list.Items(i).StartsWith(n & " (")))
                                    Next
                                    CType(find("Add"), Button).PerformClick()
-                               End Sub
-        timer.Start()
+                               End Sub, Function(x) x.Text = "Add Data")
     End Sub
 
     <Fact>

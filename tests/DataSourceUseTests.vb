@@ -32,14 +32,10 @@ Public Class DataSourceUseTests
 
     ' Answers the next modal dialog while the code under test waits on it.
     Private Sub Answer(reply As Action(Of Form))
-        Dim timer As New Timer With {.Interval = 100}
-        AddHandler timer.Tick, Sub()
-                                   Answered = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal)
-                                   If Answered Is Nothing Then Return
-                                   timer.Dispose()
-                                   reply(Answered)
-                               End Sub
-        timer.Start()
+        WhenShown(Of Form)(Sub(dialog)
+                               Answered = dialog
+                               reply(dialog)
+                           End Sub, Function(f) f.Modal)
     End Sub
 
     Private Shared Sub Drop(control As Tools.MapControl, data As IDataObject)

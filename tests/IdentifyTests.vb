@@ -28,11 +28,7 @@ Public Class IdentifyTests
     ' for each listed attribute; then closes the form.
     Private Shared Function Click(ByVal control As Tools.MapControl, ByVal x As Integer, ByVal y As Integer) As List(Of String)
         Dim shown As New List(Of String)
-        Using timer As New Timer With {.Interval = 50}
-            AddHandler timer.Tick, Sub()
-                                       Dim form = Application.OpenForms.OfType(Of FormInformationTool)().FirstOrDefault()
-                                       If form Is Nothing Then Return
-                                       timer.Stop()
+        WhenShown(Of FormInformationTool)(Sub(form)
                                        Dim sites = CType(BehindLicence.GetField(form, "trvSites"), TreeView)
                                        For Each node As TreeNode In sites.Nodes
                                            shown.Add(node.Text & ":" & String.Join(",", node.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text)))
@@ -42,10 +38,8 @@ Public Class IdentifyTests
                                            shown.Add(item.Text & "=" & item.SubItems(1).Text)
                                        Next
                                        form.Close()
-                                   End Sub
-            timer.Start()
-            BehindLicence.Run(control.Controls.OfType(Of AxMapControl)().Single(), "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
-        End Using
+                                   End Sub)
+        BehindLicence.Run(control.Controls.OfType(Of AxMapControl)().Single(), "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
         Return shown
     End Function
 

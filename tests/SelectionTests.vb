@@ -99,11 +99,7 @@ Public Class SelectionTests
 
             ' The modal dialog is read and driven from a timer while ActivateLayerManagerDialog waits.
             Dim seen As New List(Of String)
-            Dim timer As New Timer With {.Interval = 50}
-            AddHandler timer.Tick, Sub()
-                                       Dim view = Application.OpenForms.OfType(Of LayerManagement)().FirstOrDefault()
-                                       If view Is Nothing Then Return
-                                       timer.Dispose()
+            WhenShown(Of LayerManagement)(Sub(view)
                                        Dim nodes = view.Treeview.Nodes
                                        Dim leaves = {nodes(0).Nodes(0), nodes(1), nodes(2)}
                                        Dim apply = CType(view.AcceptButton, Button)
@@ -116,8 +112,7 @@ Public Class SelectionTests
                                            seen.Add(apply.Enabled & " " & layers.Take(3).All(Function(l) CType(l, IFeatureLayer).Selectable = [select]))
                                        Next
                                        CType(view.CancelButton, Button).PerformClick()
-                                   End Sub
-            timer.Start()
+                                   End Sub)
             control.ActivateLayerManagerDialog()
             Assert.Equal({"3 group,wells,roads,fields", "True,False,True False", "True True False", "False True", "True True False", "False True"}, seen)
         End Using
