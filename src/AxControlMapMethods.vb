@@ -90,6 +90,7 @@ Public Class AxControlMapMethods
             If InWGS84 Then
                 reference.GeometryCollection = GeometryCollection
             Else
+                GeometryCollectionProj = New AOGeometriesToSpatialReference(CType(map, IActiveView).Extent, New ESRITransformations(map.SpatialReference).DefaultTransformation, False).ComapssGeometries
                 reference.GeometryCollection = GeometryCollectionProj
             End If
 

@@ -39,6 +39,8 @@ Public Class AxmapControlEvents
         ' Copy is offered only when the payload carries file paths or catalogue names.
         If action = esriControlsDropAction.esriDropActionEnter AndAlso (data.CanGetFiles() Or data.CanGetNames()) Then
             Me.DragDropEffect = esriControlsDragDropEffect.esriDragDropCopy
+        ElseIf action = esriControlsDropAction.esriDropActionEnter Then
+            Me.DragDropEffect = esriControlsDragDropEffect.esriDragDropNone
         End If
 
         If action = esriControlsDropAction.esriDropActionOver Then

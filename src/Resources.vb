@@ -8,11 +8,11 @@ Public Module Resources
             resourceStream = GetAssembly().GetManifestResourceStream("Galrono.Compass.Map.ArcEngine." & strResource)
             Dim buffer(CInt(resourceStream.Length)) As Byte
             resourceStream.Read(buffer, 0, CInt(resourceStream.Length))
-            Return System.Drawing.Image.FromStream(resourceStream)
+            Return System.Drawing.Image.FromStream(New System.IO.MemoryStream(buffer))
         Catch ex As Exception
             Throw
         Finally
-            resourceStream.Close()
+            If resourceStream IsNot Nothing Then resourceStream.Close()
             resourceStream = Nothing
         End Try
     End Function

@@ -94,6 +94,7 @@ Namespace ESRI.ArcGIS.Carto
     End Interface
 
     Public Interface ILineElement
+        Property Symbol As ILineSymbol
     End Interface
 
     Public Interface IPolygonElement
@@ -125,6 +126,8 @@ Namespace ESRI.ArcGIS.Carto
     Public Class LineElement
         Inherits GraphicElement
         Implements ILineElement
+
+        Public Property Symbol As ILineSymbol = New SimpleLineSymbolClass Implements ILineElement.Symbol
     End Class
 
     Public Class PolygonElement

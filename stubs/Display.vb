@@ -51,10 +51,20 @@ Namespace ESRI.ArcGIS.Display
         Inherits IFillSymbol
     End Interface
 
-    Public Interface ISimpleLineSymbol
+    Public Interface ILineSymbol
         Inherits ISymbol
         Property Color As IColor
     End Interface
+
+    Public Interface ISimpleLineSymbol
+        Inherits ILineSymbol
+    End Interface
+
+    Public Class SimpleLineSymbolClass
+        Implements ISimpleLineSymbol
+
+        Public Property Color As IColor = New RgbColor Implements ILineSymbol.Color
+    End Class
 
     Public Class SimpleFillSymbolClass
         Implements ISimpleFillSymbol

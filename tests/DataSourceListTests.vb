@@ -31,17 +31,18 @@ Public Class DataSourceListTests
     Public Sub SelectDataSourcesListsFoldersAndGeodatabases()
         MakeShapefile(Folder, "pts", Wgs84Wkt, Dot(1, 1))
         MakeShapefile(Folder, "parcels", Wgs84Wkt, Box(0, 0, 1, 1))
-        For Each marker In {"map.lyr", "index.mxd", "plan.dxf", "roads.sdc", "elev/hdr.adf", "w/cov/info/arc.dir", "w/cov/rivers/arc.adf", "w/surf/tdenv.adf", "w/vmap/dht", "w/vmap/trans/lat"}
+        For Each marker In {"map.lyr", "index.mxd", "plan.dxf", "roads.sdc", "elev/hdr.adf", "w/cov/info/arc.dir", "w/cov/rivers/arc.adf", "w/surf/tdenv.adf", "w/vmap/dht", "w/vmap/trans/lat", "w/rpf/A.TOC"}
             MakeFile(Path.Combine(Folder, marker))
         Next
         Dim sources = List(Folder)
         Assert.Equal("elev|Grid Dataset|~/elev index.mxd|Map Document|~/index.mxd map.lyr|Layer File|~/map.lyr parcels.shp|Shapefile|~/parcels.shp " &
-                     "plan.dxf|CAD Dataset|~/plan.dxf plan.dxf|CAD Drawing|~/plan.dxf pts.shp|Shapefile|~/pts.shp roads.sdc|SDC Dataset|~/roads.sdc", Listed(sources))
+                     "plan.dxf|CAD Dataset|~/plan.dxf plan.dxf|CAD Drawing|~/plan.dxf pts.shp|Shapefile|~/pts.shp roads|SDC Dataset|~/roads.sdc", Listed(sources))
         Assert.Equal({Geometry.Polygon, Geometry.Point}, sources.OfType(Of EsriShapeFile)().OrderBy(Function(s) s.Name).Select(Function(s) s.GeometryType).ToArray())
         Assert.All(sources.OfType(Of EsriShapeFile)(), Sub(s) Assert.Equal(SpatialDatabase.Types.EsriFeatureType.FeatureTypes.Simple, s.FeatureType))
         Assert.Equal("rivers|Coverage|~/w/cov/rivers", Listed(List("w/cov")))
         Assert.Equal("surf|TIN Dataset|~/w/surf", Listed(List("w/surf")))
         Assert.Equal("trans|VPF Dataset|~/w/vmap", Listed(List("w/vmap")))
+        Assert.Equal("A.TOC|RPF Dataset|~/w/rpf", Listed(List("w/rpf")))
         Assert.Equal(Gdb, Listed(List(MakeGeodatabase(Folder, "city"))))
         Assert.Equal(Gdb.Replace("city.gdb", "county.mdb"), Listed(List(MakePersonalGeodatabase(Folder, "county"))))
     End Sub
@@ -50,7 +51,9 @@ Public Class DataSourceListTests
     Public Sub SdeConnectionFileListsItsFeatureClasses()
         Dim database = MakeGeodatabase(SdeWorkspaceFactoryClass.ServerRoot, Guid.NewGuid().ToString("N"))
         Dim sde = MakeFile(Path.Combine(Folder, "gis.sde"), "SERVER=mapserver", "DATABASE=" & Path.GetFileNameWithoutExtension(database), "USER=gis")
-        Assert.Equal("pts|Feature Class|", Listed(DataSources.SelectDatasources.SelectGeodatabase(sde)))
+        Dim sources = DataSources.SelectDatasources.SelectGeodatabase(sde)
+        Assert.Equal("pts|Feature Class|" & Path.GetFileNameWithoutExtension(database), Listed(sources))
+        Assert.True(Operations.DataSourceExists(sources(0)))
     End Sub
 
     <Fact>

@@ -48,7 +48,7 @@ Public Class DataSourceUseTests
 
     Private Sub Adds(Of T)(source As IDataSource)
         Using control = BehindLicence.CreateMapControl()
-            control.AddLayer(source)
+            Assert.True(control.AddLayer(source))
             Assert.Equal(1, Ax(control).LayerCount)
             Assert.IsType(Of T)(Ax(control).Map.Layer(0))
         End Using
@@ -76,7 +76,7 @@ Public Class DataSourceUseTests
         ' A source that is not the kind its format names: the error is shown, nothing added.
         Using control = BehindLicence.CreateMapControl()
             Answer(Sub(dialog) dialog.Close())
-            control.AddLayer(New NotAFile)
+            Assert.False(control.AddLayer(New NotAFile))
             Assert.NotNull(Answered)
             Assert.Equal(0, Ax(control).LayerCount)
         End Using

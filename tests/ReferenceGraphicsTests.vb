@@ -96,6 +96,8 @@ Public Class ReferenceGraphicsTests
     Public Sub SetAndGetSpatialReferenceInDegreesOrMapUnits()
         Using control = BehindLicence.CreateMapControl()
             Dim ax = UtmMap(control)
+            ' Nothing drawn: the view, in map units.
+            Assert.Equal(500000.0, References(ax, False).Single().CoordinateCollection(0).X)
             Dim reference As New Spatial.Reference
             reference.GeometryCollection.Add(New Spatial.Geometry(Spatial.SpatialReferenceType.Ring))
             reference.GeometryCollection(0).CoordinateCollection.AddRange({New Spatial.Coordinate(15, 45.1), New Spatial.Coordinate(15.1, 45.1), New Spatial.Coordinate(15.1, 45.2)})

@@ -87,9 +87,9 @@ Namespace Global.Galrono.Compass.Map.Arccommon.SpatialReference
 
         Private ReadOnly Geometries As New CompassSpatial.GeometryCollection
 
-        ''' <summary>The envelope as a ring of its four corners, in WGS 84.</summary>
-        Public Sub New(ByVal envelope As IEnvelope, ByVal transformation As Transformation)
-            Add(envelope, transformation.SpatialReference, True)
+        ''' <summary>The envelope as a ring of its four corners, in WGS 84 or as it is in the spatial reference.</summary>
+        Public Sub New(ByVal envelope As IEnvelope, ByVal transformation As Transformation, Optional ByVal inWGS84 As Boolean = True)
+            Add(envelope, transformation.SpatialReference, inWGS84)
         End Sub
 
         ''' <summary>The elements' geometries, in WGS 84 or as they are in the spatial reference.</summary>

@@ -61,10 +61,9 @@ Public Class SelectDatasources
             dsn = _eds.Next
             Do Until dsn Is Nothing
                 Dim raster As EsriDirectoryRasterDataset = Nothing
-                ' EndsWith here is case-sensitive, so a name ending in ".TOC" takes the other
-                ' branch. RPF table-of-contents files keep the scanned folder itself as their
-                ' directory.
-                If dsn.Name.EndsWith(".toc") Then
+                ' RPF table-of-contents files (".toc" in any case) keep the scanned folder itself
+                ' as their directory.
+                If dsn.Name.EndsWith(".toc", StringComparison.OrdinalIgnoreCase) Then
                     raster = New EsriDirectoryRasterDataset(dsn.Name, directory, EsriDirectoryRasterDataset.EsriRasterFormatType.RPF)
                 Else
                     ' Any other raster name is treated as a subfolder of the scanned folder. For
@@ -121,10 +120,9 @@ Public Class SelectDatasources
                 Dim iterfcn As IEnumDatasetName = fds.FeatureClassNames
                 fcn = iterfcn.Next
                 Do Until fcn Is Nothing
-                    ' Each entry is built from the .sdc file name and path, not from fcn. A file
-                    ' with no feature classes adds nothing, and a file with three adds three
-                    ' entries with the same name and path.
-                    dataset = New EsriSDC(sdefile.Name, sdefile.FullName)
+                    ' Each entry names its feature class, at the .sdc file's path. A file with no
+                    ' feature classes adds nothing.
+                    dataset = New EsriSDC(fcn.Name, sdefile.FullName)
                     datasources.Add(dataset)
                     fcn = iterfcn.Next
                 Loop
@@ -261,9 +259,8 @@ Public Class SelectDatasources
                     Select Case dsn.Type
                         Case esriDatasetType.esriDTFeatureClass
                             fcn = dsn
-                            ' This connection is built without the connection file, unlike the
-                            ' folder and file overloads, which pass their path.
-                            datasource = New SpatialDatabase.Esri.EsriFeatureClass(dsn.Name, New Connection.EsriGeodatabaseConnection, SpatialDatabase.Types.EsriFeatureType.GetValue(fcn.FeatureType), SpatialDatabase.Types.EsriGeometryType.GetValue(fcn.ShapeType))
+                            ' The connection is the one the dataset's SDE workspace describes.
+                            datasource = New SpatialDatabase.Esri.EsriFeatureClass(dsn.Name, DataSourceWorkspace.GetConnection(dsn), SpatialDatabase.Types.EsriFeatureType.GetValue(fcn.FeatureType), SpatialDatabase.Types.EsriGeometryType.GetValue(fcn.ShapeType))
                         Case esriDatasetType.esriDTFeatureDataset
 
                         Case esriDatasetType.esriDTText

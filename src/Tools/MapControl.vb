@@ -292,6 +292,7 @@ Partial Public Class MapControl : Inherits Map.MapControl
     Dim view As New LayerManagement
     Dim controler As New LayerManagementControler(view, ArcMapControl)
     view.ShowDialog()
+    view.Dispose()
   End Sub
 
   Public Overrides Sub ActivateProjectionManagerDialog()
@@ -332,7 +333,7 @@ Partial Public Class MapControl : Inherits Map.MapControl
   End Function
 
   Public Overrides Function AddLayer(ByVal dataSource As BusinessLayer.DataSources.IDataSource) As Boolean
-    Const success As Boolean = True
+    Dim success As Boolean = True
 
     Dim layerPreview As New Arccommon.Layers.Preview(Me.ArcMapControl)
     Try
@@ -389,11 +390,11 @@ Partial Public Class MapControl : Inherits Map.MapControl
       End Select
 
     Catch exception As Exception
-      ' Failures are only shown to the user. The function still returns True.
+      ' Failures are shown to the user and reported as False.
       MessageBox.Show("An error has occurred in MapControl:AddLayer " & exception.Message)
+      success = False
     End Try
 
-    ' success is a constant, so every call reports True.
     Return success
   End Function
 

@@ -46,7 +46,18 @@ Namespace Tools
 
             Dim av As IActiveView = MapControl.ActiveView
             Dim newExtent As IEnvelope
+            Dim NewEnv As IEnvelope = Nothing
 
+            If MapFeedBack IsNot Nothing Then
+                NewEnv = MapFeedBack.Stop
+
+                ' Test for user double clicking on map or just with points that coincide exactly
+                ' Such as a marker in geocoder search: such a box zooms as a click does.
+                If (NewEnv.Width = 0 Or NewEnv.Height = 0) Then
+                    MapFeedBack = Nothing
+                    IsMouseDown = False
+                End If
+            End If
             If MapFeedBack Is Nothing Then
                 newExtent = av.Extent
                 ' For example a 1000 by 800 view becomes 2000 by 1600, centred on the pressed
@@ -54,14 +65,6 @@ Namespace Tools
                 newExtent.Expand(2, 2, True)
                 newExtent.CenterAt(MapPoint)
             Else
-                Dim NewEnv As IEnvelope = MapFeedBack.Stop
-
-                ' Test for user double clicking on map or just with points that coincide exactly
-                ' Such as a marker in geocoder search.
-                If (NewEnv.Width = 0 Or NewEnv.Height = 0) Then
-                    MapFeedBack = Nothing
-                    IsMouseDown = False
-                End If
 
                 ' Each axis is scaled by view size over box size, so a smaller box zooms out
                 ' further.

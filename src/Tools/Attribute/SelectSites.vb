@@ -70,7 +70,7 @@ Namespace Tools.Attribute
                         End If
                     End If
                     'Select a layer which is hidden.
-                    If SelectSites.IsHiddenLayer(layers, layer) Then
+                    If layer IsNot Nothing AndAlso SelectSites.IsHiddenLayer(layers, layer) Then
                         SelectSites.ReloadLayer(mapcontrol.Map, layer)
                     End If
                 Next
@@ -205,8 +205,9 @@ Namespace Tools.Attribute
                 ' this tool.
                 graphicContainer.DeleteAllElements()
 
-                ' Tested in order point, polyline, polygon. Any other geometry throws
-                ' IndexOutOfRangeException after the container has already been cleared.
+                ' Tested in order point, polyline, polygon (an envelope counts as a polygon). Any
+                ' other geometry throws IndexOutOfRangeException after the container has already
+                ' been cleared.
                 If SelectSites.IsPoint(shape) Then
 
                     'Marker Element
@@ -225,6 +226,9 @@ Namespace Tools.Attribute
                     lineElement = New LineElement
                     element = DirectCast(lineElement, ESRI.ArcGIS.Carto.IElement)
                     element.Geometry = shape
+                    simpleLineSymbol = New ESRI.ArcGIS.Display.SimpleLineSymbolClass
+                    simpleLineSymbol.Color = red
+                    lineElement.Symbol = simpleLineSymbol
 
                     graphicContainer.AddElement(element, 0)
 
@@ -241,6 +245,7 @@ Namespace Tools.Attribute
                     'Set simple fill symbol properties.
                     simpleFillSymbol = DirectCast(polygonElement, IFillShapeElement).Symbol
                     simpleFillSymbol.Color = green
+                    DirectCast(polygonElement, IFillShapeElement).Symbol = simpleFillSymbol
 
                     graphicContainer.AddElement(element, 0)
 
@@ -292,7 +297,7 @@ Namespace Tools.Attribute
         Private Shared Function IsRegion(ByVal shape As IGeometry) As Boolean
             If shape Is Nothing Then Throw New ArgumentNullException("shape")
             Dim point As IPolygon = TryCast(shape, IPolygon)
-            If Not point Is Nothing Then Return True
+            If Not point Is Nothing OrElse TypeOf shape Is IEnvelope Then Return True
             Return False
         End Function
 
