@@ -26,14 +26,14 @@ Public Class AxControlMapMethods
         Return Reference
     End Function
 
-    Public Shared Function MapExtentToGeometries(ByVal envelope As IEnvelope) As GeometryCollection
+    Public Shared Function MapExtentToGeometries(ByVal envelope As IEnvelope, Optional ByVal inWGS84 As Boolean = True) As GeometryCollection
         ' - Create an AO Polygon 
         ' - Translate AO res Geom 2 Geometry 
         Dim Reference As New Reference()
         ' Uses the default transformation for the envelope's own spatial reference.
         Dim ESRITransformations As New ESRITransformations(envelope.SpatialReference)
 
-        Dim PolygonConverter As New AOGeometriesToSpatialReference(envelope, ESRITransformations.DefaultTransformation)
+        Dim PolygonConverter As New AOGeometriesToSpatialReference(envelope, ESRITransformations.DefaultTransformation, inWGS84)
         Return PolygonConverter.ComapssGeometries
     End Function
 
@@ -90,7 +90,7 @@ Public Class AxControlMapMethods
             If InWGS84 Then
                 reference.GeometryCollection = GeometryCollection
             Else
-                GeometryCollectionProj = New AOGeometriesToSpatialReference(CType(map, IActiveView).Extent, New ESRITransformations(map.SpatialReference).DefaultTransformation, False).ComapssGeometries
+                GeometryCollectionProj = MapExtentToGeometries(CType(map, IActiveView).Extent, False)
                 reference.GeometryCollection = GeometryCollectionProj
             End If
 
