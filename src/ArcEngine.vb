@@ -30,7 +30,7 @@ Public Class ArcEngine
         Get
             ' The trailing dot is needed because file names are appended directly, giving e.g.
             ' "Galrono.Compass.Map.ArcEngine.Default.cur".
-            Return "Galrono.Compass.Map.ArcEngine."
+            Return ArcEngineRootNamespace
         End Get
     End Property
 

@@ -100,9 +100,9 @@ Public Class AxControlMapMethods
 
     Public Shared Sub GetSelectedSpatialReferences(ByVal map As IMap, ByVal reference As IReference, ByVal InWGS84 As Boolean)
 
-        ' Default lookup uses graphics tagged SpatialReferenceGraphics, graphics type 0, with
-        ' selected False.
-        GetSelectedSpatialReferences(map, reference, InWGS84, "SpatialReferenceGraphics", 0, False)
+        ' Default lookup uses graphics tagged SpatialReferenceGraphics, of every graphics type,
+        ' with selected False.
+        GetSelectedSpatialReferences(map, reference, InWGS84, SpatialRefGraphics, Arccommon.SpatialReference.Elements.Graphics.All, False)
 
     End Sub
 
@@ -159,7 +159,7 @@ Public Class AxControlMapMethods
             Dim graphicsContainer = CType(mapControl.Map, IGraphicsContainer)
             ' The element is built with the Digitised tag. Its Name is then set to the caller's
             ' tag.
-            Dim graphicElement As ESRI.ArcGIS.Carto.IGraphicElement = geometryConverter.GetGraphicElement(geometry, "SpatialReferenceGraphicsDigitised", SelectionColour)
+            Dim graphicElement As ESRI.ArcGIS.Carto.IGraphicElement = geometryConverter.GetGraphicElement(geometry, SpatialRefGraphicsDigitised, SelectionColour)
 
             'Get the element's properties and add the tag to the element.
             If graphicElement IsNot Nothing Then

@@ -7,8 +7,8 @@ Module Constants
     Friend Const ControlName As String = "ArcEngine"
 
     ''' <summary>
-    ''' These tag strings must match the literals in AxControlMapMethods, which passes
-    ''' SpatialReferenceGraphics and SpatialReferenceGraphicsDigitised directly.
+    ''' Tags (element names) of the spatial reference graphics. A tag names a group: the
+    ''' Digitised, Selected and Bounds graphics also count as SpatialRefGraphics.
     ''' </summary>
     Friend Const SpatialRefGraphics As String = "SpatialReferenceGraphics"
     Friend Const SpatialRefGraphicsDigitised As String = "SpatialReferenceGraphicsDigitised"

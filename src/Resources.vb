@@ -5,7 +5,7 @@ Public Module Resources
         Try
             ' The manifest name is the namespace plus the file name, for example
             ' "Galrono.Compass.Map.ArcEngine.x.png".
-            resourceStream = GetAssembly().GetManifestResourceStream("Galrono.Compass.Map.ArcEngine." & strResource)
+            resourceStream = GetAssembly().GetManifestResourceStream(ArcEngineRootNamespace & strResource)
             Dim buffer(CInt(resourceStream.Length)) As Byte
             resourceStream.Read(buffer, 0, CInt(resourceStream.Length))
             Return System.Drawing.Image.FromStream(New System.IO.MemoryStream(buffer))

@@ -28,7 +28,7 @@ Namespace Tools
             selectionColour = New RgbColor
             selectionColour.Red = 255
             'delete all bounds graphics
-            GraphicOperations.DeleteGraphics("SpatialReferenceGraphicsBounds", Me.MapControl.ActiveView)
+            GraphicOperations.DeleteGraphics(SpatialRefGraphicsBounds, Me.MapControl.ActiveView)
             'create a new empty envelope.
             Me.UnionEnvelope = New Envelope
             'Iterate layers and find the union of objects
@@ -36,7 +36,7 @@ Namespace Tools
             For index = 0 To Me.MapControl.Map.LayerCount - 1
                 Me.ProcessLayer(Me.MapControl.Map.Layer(index))
             Next
-            AxControlMapMethods.CreateSpatialReferences(Me.UnionEnvelope, Me.MapControl, "SpatialReferenceGraphicsBounds", selectionColour)
+            AxControlMapMethods.CreateSpatialReferences(Me.UnionEnvelope, Me.MapControl, SpatialRefGraphicsBounds, selectionColour)
         End Sub
 #End Region
 

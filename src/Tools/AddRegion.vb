@@ -10,7 +10,7 @@ Namespace Tools
 
         Public Sub New()
             MyBase.New()
-            Me.ActionCursor = New Cursor(Me.GetType().Assembly.GetManifestResourceStream("Galrono.Compass.Map.ArcEngine.CadCorpSpanner.cur"))
+            Me.ActionCursor = New Cursor(Me.GetType().Assembly.GetManifestResourceStream(ArcEngineRootNamespace & "CadCorpSpanner.cur"))
         End Sub
 
 #Region "Overrides"

@@ -42,7 +42,7 @@ Namespace Tools
         Protected Sub CreateSpatialReferenceGraphic(ByVal geometry As IGeometry)
             ' A Nothing or empty geometry adds no graphic.
             If Not geometry Is Nothing AndAlso Not geometry.IsEmpty Then
-                AxControlMapMethods.CreateSpatialReferences(geometry, Me.MapControl, "SpatialReferenceGraphicsDigitised", Me.SelectionColour)
+                AxControlMapMethods.CreateSpatialReferences(geometry, Me.MapControl, SpatialRefGraphicsDigitised, Me.SelectionColour)
             End If
         End Sub
 #End Region

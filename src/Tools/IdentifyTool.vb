@@ -33,7 +33,7 @@ Friend NotInheritable Class IdentifyTool
     ''' <remarks></remarks>
     Public Sub New()
         MyBase.New()
-        Me.ActionCursor = New Cursor(Me.GetType().Assembly.GetManifestResourceStream("Galrono.Compass.Map.ArcEngine.Identify.cur"))
+        Me.ActionCursor = New Cursor(Me.GetType().Assembly.GetManifestResourceStream(ArcEngineRootNamespace & "Identify.cur"))
     End Sub
 
 #End Region

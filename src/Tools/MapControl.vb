@@ -117,7 +117,7 @@ Partial Public Class MapControl : Inherits Map.MapControl
   Private Sub Setup()
     LicenseSingleton.LicenseApplication()
     Me.Icon = Resources.GetImageResource(ArcMapImage)
-    Me.Text = "ArcEngine"
+    Me.Text = ControlName
 
     ' Arc common classes
     SetupArcMap()
@@ -233,8 +233,8 @@ Partial Public Class MapControl : Inherits Map.MapControl
   End Sub
 
   Public Overrides Sub ActivateClearSpatialReference()
-    GraphicOperations.DeleteGraphics("SpatialReferenceGraphics", Me.ArcMapControl)
-    GraphicOperations.DeleteGraphics("SpatialReferenceGraphics", Me.ArcMapControl)
+    GraphicOperations.DeleteGraphics(SpatialRefGraphics, Me.ArcMapControl)
+    GraphicOperations.DeleteGraphics(SpatialRefGraphics, Me.ArcMapControl)
 
     Me.MapSpatialReferences.Clear()
 
@@ -425,7 +425,7 @@ Partial Public Class MapControl : Inherits Map.MapControl
     If .LayerCount = 0 Then Exit Function
 
     ' The search-area graphics go before the layers, so none stay behind on an empty map.
-    GraphicOperations.DeleteGraphics("SpatialReferenceGraphics", Me.ArcMapControl.ActiveView)
+    GraphicOperations.DeleteGraphics(SpatialRefGraphics, Me.ArcMapControl.ActiveView)
 
     ' Remove all layers in order to
     ' set the spatial reference on the
@@ -499,9 +499,9 @@ Partial Public Class MapControl : Inherits Map.MapControl
 
   Public Overrides Function SetSpatialReference(ByVal spatialReference As BusinessLayer.Spatial.IReference, Optional ByVal FromWGS84 As Boolean = True) As Boolean
     Dim refresh As BusinessLayer.Spatial.IGeometry = Nothing
-    GraphicOperations.DeleteGraphics("SpatialReferenceGraphics", Me.ArcMapControl.ActiveView)
+    GraphicOperations.DeleteGraphics(SpatialRefGraphics, Me.ArcMapControl.ActiveView)
 
-    Arccommon.SpatialReference.DisplaySpatialReference.Display(spatialReference, Me.ArcMapControl, "SpatialReferenceGraphics", FromWGS84)
+    Arccommon.SpatialReference.DisplaySpatialReference.Display(spatialReference, Me.ArcMapControl, SpatialRefGraphics, FromWGS84)
 
     If Arccommon.SpatialReference.DisplaySpatialReference.RefreshGeometry IsNot Nothing Then
       Me.ArcMapControl.ActiveView.PartialRefresh(esriViewDrawPhase.esriViewGraphics, Nothing, Arccommon.SpatialReference.DisplaySpatialReference.RefreshGeometry.Envelope)

@@ -12,7 +12,7 @@ Namespace Tools
         Sub New(ByVal Transformation As Arccommon.Transformation)
             ' The cursor is read from a resource embedded in this assembly, so this name must
             ' match the embedded resource name exactly.
-            ActionCursor = New System.Windows.Forms.Cursor(Me.GetType().Assembly.GetManifestResourceStream("Galrono.Compass.Map.ArcEngine.Select.cur"))
+            ActionCursor = New System.Windows.Forms.Cursor(Me.GetType().Assembly.GetManifestResourceStream(ArcEngineRootNamespace & "Select.cur"))
             SelectionColour = New ESRI.ArcGIS.Display.RgbColor
             SelectionColour.Red = 255
             CurrentTransformation = Transformation

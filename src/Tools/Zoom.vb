@@ -67,10 +67,10 @@ Namespace Tools
             ' Cursors are loaded only when the assembly has manifest resources; otherwise both
             ' stay Nothing.
             If strNames.GetLength(0) > 0 Then
-                ZoomCur = New Cursor(Me.GetType().Assembly.GetManifestResourceStream("Galrono.Compass.Map.ArcEngine." & iconBaseName & ".cur"))
+                ZoomCur = New Cursor(Me.GetType().Assembly.GetManifestResourceStream(ArcEngineRootNamespace & iconBaseName & ".cur"))
                 ' The base name appears twice in the move cursor name, so "ZoomIn" needs a
                 ' resource ending in "ZoomInMoveZoomIn.cur".
-                MoveZoomCur = New Cursor(Me.GetType().Assembly.GetManifestResourceStream("Galrono.Compass.Map.ArcEngine." & iconBaseName & "Move" & iconBaseName & ".cur"))
+                MoveZoomCur = New Cursor(Me.GetType().Assembly.GetManifestResourceStream(ArcEngineRootNamespace & iconBaseName & "Move" & iconBaseName & ".cur"))
             End If
             HookHelper = New HookHelper
         End Sub
@@ -105,7 +105,7 @@ Namespace Tools
         Public Overridable Sub OnKeyDown(ByVal keyCode As Integer, ByVal Shift As Integer) Implements ESRI.ArcGIS.SystemUI.ITool.OnKeyDown
             ' Escape only cancels while a zoom is in progress; clearing the feedback makes the
             ' next gesture start a fresh box.
-            If IsMouseDown AndAlso keyCode = 27 Then ' ESC key
+            If IsMouseDown AndAlso keyCode = Keys.Escape Then
                 IsMouseDown = False
                 MapFeedBack = Nothing
                 ' Redrawing the foreground phase erases the rubber band left on screen.
