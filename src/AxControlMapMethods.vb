@@ -34,7 +34,7 @@ Public Class AxControlMapMethods
         Dim ESRITransformations As New ESRITransformations(envelope.SpatialReference)
 
         Dim PolygonConverter As New AOGeometriesToSpatialReference(envelope, ESRITransformations.DefaultTransformation, inWGS84)
-        Return PolygonConverter.ComapssGeometries
+        Return PolygonConverter.CompassGeometries
     End Function
 
     Public Shared Function GetSpatialReferences(ByVal map As IMapControl2, ByVal reference As IReference, ByVal InWGS84 As Boolean) As IReference
@@ -125,9 +125,9 @@ Public Class AxControlMapMethods
             '   map, if the display spatial reference is not in GCS: WGS 84 
             If TypeOf (map.SpatialReference) Is IProjectedCoordinateSystem Or Not (InWGS84) Then
                 ' Send them to the parser to determine the geometries.
-                Dim SelectedConvertor2Ref83 As New AOGeometriesToSpatialReference(gConLayerGraphics, map.SpatialReference, Transformation, False)
+                Dim SelectedConvertor2MapRef As New AOGeometriesToSpatialReference(gConLayerGraphics, map.SpatialReference, Transformation, False)
 
-                ModelGeometries = SelectedConvertor2Ref83.ComapssGeometries
+                ModelGeometries = SelectedConvertor2MapRef.CompassGeometries
 
             End If
 
@@ -135,7 +135,7 @@ Public Class AxControlMapMethods
             Dim SelectedConvertor2Ref84 As New AOGeometriesToSpatialReference(gConLayerGraphics)
 
             ' Send them to the parser to determine the geometries.
-            Dim SelectedGeometries As GeometryCollection = SelectedConvertor2Ref84.ComapssGeometries
+            Dim SelectedGeometries As GeometryCollection = SelectedConvertor2Ref84.CompassGeometries
 
 
             If InWGS84 Then

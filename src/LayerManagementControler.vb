@@ -5,7 +5,7 @@ Imports ESRI.ArcGIS.Carto
 ''' flag, and layers are only changed when Apply is clicked.
 ''' </summary>
 Public Class LayerManagementControler
-    Private WithEvents LayerMangementForm As LayerManagement
+    Private WithEvents LayerManagementForm As LayerManagement
     Private WithEvents ButtonCancel As Button
     Private WithEvents ButtonApply As Button
     Private WithEvents TreeView As TreeView
@@ -16,28 +16,28 @@ Public Class LayerManagementControler
     ''' <summary>
     ''' Constructor
     ''' </summary>
-    ''' <param name="layermangement"></param>
+    ''' <param name="view"></param>
     ''' <param name="mapcontrol"></param>
     ''' <remarks></remarks>
-    Public Sub New(ByVal layermangement As LayerManagement, ByVal mapcontrol As ESRI.ArcGIS.Controls.IMapControl2)
-        Me.LayerMangementForm = layermangement
+    Public Sub New(ByVal view As LayerManagement, ByVal mapcontrol As ESRI.ArcGIS.Controls.IMapControl2)
+        Me.LayerManagementForm = view
         ' The form's CancelButton and AcceptButton must be Buttons, or the DirectCast throws
         ' InvalidCastException.
-        Me.ButtonCancel = DirectCast(Me.LayerMangementForm.CancelButton, Button)
-        Me.ButtonApply = DirectCast(Me.LayerMangementForm.AcceptButton, Button)
-        Me.TreeView = Me.LayerMangementForm.Treeview
+        Me.ButtonCancel = DirectCast(Me.LayerManagementForm.CancelButton, Button)
+        Me.ButtonApply = DirectCast(Me.LayerManagementForm.AcceptButton, Button)
+        Me.TreeView = Me.LayerManagementForm.Treeview
         ' Menu order is fixed: item 0 is Select all and item 1 is Unselect all. Reordering the
         ' menu swaps the two actions.
-        Me.UnselectAllToolStripMenuItem = DirectCast(Me.LayerMangementForm.SelectionMenu.Items(1), ToolStripMenuItem)
-        Me.SelectAllToolStripMenuItem = DirectCast(Me.LayerMangementForm.SelectionMenu.Items(0), ToolStripMenuItem)
-        Me.LoadListView(mapcontrol)
+        Me.UnselectAllToolStripMenuItem = DirectCast(Me.LayerManagementForm.SelectionMenu.Items(1), ToolStripMenuItem)
+        Me.SelectAllToolStripMenuItem = DirectCast(Me.LayerManagementForm.SelectionMenu.Items(0), ToolStripMenuItem)
+        Me.LoadTreeView(mapcontrol)
     End Sub
 
     ''' <summary>
-    ''' Load the list view with all layers
+    ''' Load the tree view with all layers
     ''' </summary>
     ''' <remarks></remarks>
-    Private Sub LoadListView(ByVal mapcontrol As ESRI.ArcGIS.Controls.IMapControl2)
+    Private Sub LoadTreeView(ByVal mapcontrol As ESRI.ArcGIS.Controls.IMapControl2)
         ' If the control has no map, the tree stays empty.
         Me.map = mapcontrol.Map
         Dim layer As ILayer = Nothing
@@ -99,13 +99,13 @@ Public Class LayerManagementControler
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub ButtonApply_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonApply.Click
-        Me.LayerMangementForm.UseWaitCursor = True
+        Me.LayerManagementForm.UseWaitCursor = True
         'iterate the nodes
         Dim node As TreeNode
         For Each node In Me.TreeView.Nodes
             Me.SetSelectable(node)
         Next
-        Me.LayerMangementForm.UseWaitCursor = False
+        Me.LayerManagementForm.UseWaitCursor = False
         'Disable the apply button
         Me.ButtonApply.Enabled = False
     End Sub
@@ -137,22 +137,22 @@ Public Class LayerManagementControler
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub SelectAllToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SelectAllToolStripMenuItem.Click
-        Me.LayerMangementForm.UseWaitCursor = True
+        Me.LayerManagementForm.UseWaitCursor = True
         Dim node As TreeNode
         For Each node In Me.TreeView.Nodes
-            Me.UnSelect(node, True)
+            Me.SetChecked(node, True)
         Next
-        Me.LayerMangementForm.UseWaitCursor = False
+        Me.LayerManagementForm.UseWaitCursor = False
     End Sub
 
     ''' <summary>
     ''' Only leaf nodes are checked or unchecked. Layers are not touched until Apply is clicked.
     ''' </summary>
-    Private Sub UnSelect(ByVal node As TreeNode, ByVal [select] As Boolean)
+    Private Sub SetChecked(ByVal node As TreeNode, ByVal [select] As Boolean)
         If node.Nodes.Count > 0 Then
             Dim i As Integer
             For i = 0 To node.Nodes.Count - 1
-                Me.UnSelect(node.Nodes(i), [select])
+                Me.SetChecked(node.Nodes(i), [select])
             Next
         Else
             node.Checked = [select]
@@ -167,11 +167,11 @@ Public Class LayerManagementControler
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub UnselectAllToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UnselectAllToolStripMenuItem.Click
-        Me.LayerMangementForm.UseWaitCursor = True
+        Me.LayerManagementForm.UseWaitCursor = True
         Dim node As TreeNode
         For Each node In Me.TreeView.Nodes
-            Me.UnSelect(node, False)
+            Me.SetChecked(node, False)
         Next
-        Me.LayerMangementForm.UseWaitCursor = False
+        Me.LayerManagementForm.UseWaitCursor = False
     End Sub
 End Class

@@ -141,7 +141,7 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Offline
         End Sub
 
         ''' <summary>Copies the coverage folder and its workspace's info folder.</summary>
-        Public Sub CopyCovererage(ByVal directory As DirectoryInfo, ByRef outPath As String)
+        Public Sub CopyCoverage(ByVal directory As DirectoryInfo, ByRef outPath As String)
             outPath = FileSystem.CopyArcInfoFolder(directory, Destination)
         End Sub
     End Class
@@ -151,7 +151,7 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Offline
     ''' </summary>
     Public Interface IGeodatabase
         Sub CopyFeatureClass()
-        Sub CopyFeaturedataset()
+        Sub CopyFeatureDataset()
         Sub CopyRasterCatalog()
         Sub CopyRasterDataset()
         ReadOnly Property TargetPath() As String
@@ -186,7 +186,7 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Offline
             Copy(esriDatasetType.esriDTFeatureClass)
         End Sub
 
-        Public Sub CopyFeaturedataset() Implements IGeodatabase.CopyFeaturedataset
+        Public Sub CopyFeatureDataset() Implements IGeodatabase.CopyFeatureDataset
             Copy(esriDatasetType.esriDTFeatureDataset)
         End Sub
 
@@ -267,7 +267,7 @@ Namespace Global.Galrono.Compass.Map.Arccommon.Offline
             Copy(esriDatasetType.esriDTFeatureClass)
         End Sub
 
-        Public Sub CopyFeaturedataset() Implements IGeodatabase.CopyFeaturedataset
+        Public Sub CopyFeatureDataset() Implements IGeodatabase.CopyFeatureDataset
             Copy(esriDatasetType.esriDTFeatureDataset)
         End Sub
 

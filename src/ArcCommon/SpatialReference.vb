@@ -110,7 +110,7 @@ Namespace Global.Galrono.Compass.Map.Arccommon.SpatialReference
             Next
         End Sub
 
-        Public ReadOnly Property ComapssGeometries() As Global.Galrono.Compass.BusinessLayer.Spatial.GeometryCollection
+        Public ReadOnly Property CompassGeometries() As Global.Galrono.Compass.BusinessLayer.Spatial.GeometryCollection
             Get
                 Return Geometries
             End Get

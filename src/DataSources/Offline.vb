@@ -96,7 +96,7 @@ Public Class Offline
 
                         Case My.Resources.ESRICoverage.ToLower
 
-                            Call New Galrono.Compass.Map.Arccommon.Offline.Coverage(destinationDirectory).CopyCovererage(dataSourceDirectory, outData.Path)
+                            Call New Galrono.Compass.Map.Arccommon.Offline.Coverage(destinationDirectory).CopyCoverage(dataSourceDirectory, outData.Path)
 
 
                         Case My.Resources.ESRIGridDataset.ToLower
@@ -166,7 +166,7 @@ Public Class Offline
                         Case ESRI.ArcGIS.Geodatabase.esriDatasetType.esriDTFeatureClass
                             Call currentGeodatabase.CopyFeatureClass()
                         Case ESRI.ArcGIS.Geodatabase.esriDatasetType.esriDTFeatureDataset
-                            Call currentGeodatabase.CopyFeaturedataset()
+                            Call currentGeodatabase.CopyFeatureDataset()
                         Case ESRI.ArcGIS.Geodatabase.esriDatasetType.esriDTRasterCatalog
                             Call currentGeodatabase.CopyRasterCatalog()
                         Case ESRI.ArcGIS.Geodatabase.esriDatasetType.esriDTRasterDataset

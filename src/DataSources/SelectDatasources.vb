@@ -114,7 +114,7 @@ Public Class SelectDatasources
             _eds = directoryHelper.GetDirectoryDatasets(path, _factory.SDCFactory)
             dsn = _eds.Next
             Do Until dsn Is Nothing
-                Dim sdefile As New FileInfo(path.FullName & "\" & dsn.Name)
+                Dim sdcFile As New FileInfo(path.FullName & "\" & dsn.Name)
                 Dim fds As IFeatureDatasetName = dsn
                 Dim fcn As IDatasetName
                 Dim iterfcn As IEnumDatasetName = fds.FeatureClassNames
@@ -122,7 +122,7 @@ Public Class SelectDatasources
                 Do Until fcn Is Nothing
                     ' Each entry names its feature class, at the .sdc file's path. A file with no
                     ' feature classes adds nothing.
-                    dataset = New EsriSDC(fcn.Name, sdefile.FullName)
+                    dataset = New EsriSDC(fcn.Name, sdcFile.FullName)
                     datasources.Add(dataset)
                     fcn = iterfcn.Next
                 Loop
@@ -151,12 +151,12 @@ Public Class SelectDatasources
     ''' searched.
     ''' </summary>
     Private Shared Sub LyrFiles(ByVal path As DirectoryInfo, ByRef datasources As DataSourceCollection)
-        Dim mfds As FileInfo()
-        mfds = path.GetFiles("*.lyr")
-        Dim mfd As FileInfo
+        Dim layerFiles As FileInfo()
+        layerFiles = path.GetFiles("*.lyr")
+        Dim layerFile As FileInfo
         Dim dataset As EsriFile
-        For Each mfd In mfds
-            dataset = New EsriFile(mfd.Name, mfd, EsriFile.FileType.LayerFile)
+        For Each layerFile In layerFiles
+            dataset = New EsriFile(layerFile.Name, layerFile, EsriFile.FileType.LayerFile)
             datasources.Add(dataset)
         Next
     End Sub
@@ -384,69 +384,69 @@ Public Class SelectDatasources
         datasource = Nothing
         Dim datasets As Map.ArcMap.Dialogs.LayerDialog.DialogDatasets = dialog.Datasets
         If Not datasets Is Nothing Then
-            For Each dialogDatset As Map.ArcMap.Dialogs.LayerDialog.DialogDataset In dialog.Datasets
+            For Each dialogDataset As Map.ArcMap.Dialogs.LayerDialog.DialogDataset In dialog.Datasets
                 Dim cat As Boolean = False
                 datasource = Nothing
-                Select Case dialogDatset.DataType
+                Select Case dialogDataset.DataType
                     Case My.Resources.SDCFeatureDataset.ToLower
-                        datasource = New EsriSDC(dialogDatset.DatasetNameString, New FileInfo(dialogDatset.Database))
+                        datasource = New EsriSDC(dialogDataset.DatasetNameString, New FileInfo(dialogDataset.Database))
                     Case My.Resources.Layer.ToLower
-                        datasource = New EsriFile(dialogDatset.DatasetNameString, New FileInfo(dialogDatset.Database), EsriFile.FileType.LayerFile)
+                        datasource = New EsriFile(dialogDataset.DatasetNameString, New FileInfo(dialogDataset.Database), EsriFile.FileType.LayerFile)
                     Case My.Resources.MapDocument.ToLower
-                        datasource = New EsriFile(dialogDatset.DatasetNameString, New FileInfo(dialogDatset.Database), EsriFile.FileType.MapDocument)
+                        datasource = New EsriFile(dialogDataset.DatasetNameString, New FileInfo(dialogDataset.Database), EsriFile.FileType.MapDocument)
                     Case My.Resources.Shapefile.ToLower
-                        Dim featureClass = CType(dialogDatset.Dataset, IFeatureClass)
-                        datasource = New EsriShapeFile(dialogDatset.DatasetNameString, New FileInfo(dialogDatset.Database), Types.EsriFeatureType.GetValue(featureClass.FeatureType), Types.EsriGeometryType.GetValue(featureClass.ShapeType))
+                        Dim featureClass = CType(dialogDataset.Dataset, IFeatureClass)
+                        datasource = New EsriShapeFile(dialogDataset.DatasetNameString, New FileInfo(dialogDataset.Database), Types.EsriFeatureType.GetValue(featureClass.FeatureType), Types.EsriGeometryType.GetValue(featureClass.ShapeType))
                     Case My.Resources.Coverage.ToLower
-                        Dim coverageDatasetName As IDatasetName = dialogDatset.Dataset.FullName
+                        Dim coverageDatasetName As IDatasetName = dialogDataset.Dataset.FullName
                         Dim coverageName As ICoverageName = coverageDatasetName
-                        datasource = New EsriCoverage(dialogDatset.DatasetNameString, New DirectoryInfo(dialogDatset.Database), Types.EsriCoverageType.GetValue(coverageName.CoverageType))
+                        datasource = New EsriCoverage(dialogDataset.DatasetNameString, New DirectoryInfo(dialogDataset.Database), Types.EsriCoverageType.GetValue(coverageName.CoverageType))
                     Case My.Resources.CADFeatureDataset.ToLower
-                        datasource = New EsriCADDataset(dialogDatset.DatasetNameString, New FileInfo(dialogDatset.Database))
+                        datasource = New EsriCADDataset(dialogDataset.DatasetNameString, New FileInfo(dialogDataset.Database))
                     Case My.Resources.CADDrawing.ToLower
-                        datasource = New EsriFile(dialogDatset.DatasetNameString, New FileInfo(dialogDatset.Database), EsriFile.FileType.CadDrawing)
+                        datasource = New EsriFile(dialogDataset.DatasetNameString, New FileInfo(dialogDataset.Database), EsriFile.FileType.CadDrawing)
                     Case My.Resources.TINDataset.ToLower
-                        datasource = New EsriTin(dialogDatset.DatasetNameString, New DirectoryInfo(dialogDatset.Database))
+                        datasource = New EsriTin(dialogDataset.DatasetNameString, New DirectoryInfo(dialogDataset.Database))
                     Case My.Resources.VPFCoverage.ToLower
                         ' VPF coverages also take their folder from the workspace path rather than
                         ' from Database.
-                        datasource = New EsriVPF(dialogDatset.DatasetNameString, New DirectoryInfo(dialogDatset.Dataset.Workspace.PathName))
+                        datasource = New EsriVPF(dialogDataset.DatasetNameString, New DirectoryInfo(dialogDataset.Dataset.Workspace.PathName))
                     Case My.Resources.RasterDataset.ToLower
-                        Dim rasterDataset = CType(dialogDatset.Dataset, IRasterDataset)
+                        Dim rasterDataset = CType(dialogDataset.Dataset, IRasterDataset)
                         ' Only Grid and RPF formats produce an entry. Any other raster format
                         ' leaves datasource as Nothing, and the pick is dropped.
                         Select Case rasterDataset.Format.ToLower
                             Case My.Resources.Grid.ToLower
-                                datasource = New EsriDirectoryRasterDataset(dialogDatset.DatasetNameString, New DirectoryInfo(dialogDatset.Database), EsriDirectoryRasterDataset.EsriRasterFormatType.Grid, rasterDataset.CompressionType, rasterDataset.Format)
+                                datasource = New EsriDirectoryRasterDataset(dialogDataset.DatasetNameString, New DirectoryInfo(dialogDataset.Database), EsriDirectoryRasterDataset.EsriRasterFormatType.Grid, rasterDataset.CompressionType, rasterDataset.Format)
                             Case My.Resources.RPF.ToLower
                                 ' RPF rasters take their folder from the dataset's workspace path
                                 ' rather than from Database.
-                                datasource = New EsriDirectoryRasterDataset(dialogDatset.DatasetNameString, New DirectoryInfo(dialogDatset.Dataset.Workspace.PathName), EsriDirectoryRasterDataset.EsriRasterFormatType.RPF, rasterDataset.CompressionType, rasterDataset.Format)
+                                datasource = New EsriDirectoryRasterDataset(dialogDataset.DatasetNameString, New DirectoryInfo(dialogDataset.Dataset.Workspace.PathName), EsriDirectoryRasterDataset.EsriRasterFormatType.RPF, rasterDataset.CompressionType, rasterDataset.Format)
                         End Select
                     ' Types not named above are accepted only from file geodatabase, personal
                     ' geodatabase or SDE workspaces. Within those, only the four dataset types
                     ' below become entries.
                     Case Else
-                        Dim datasetName As IDatasetName = dialogDatset.Dataset.FullName
+                        Dim datasetName As IDatasetName = dialogDataset.Dataset.FullName
                         If datasetName.WorkspaceName.Category.ToLower = My.Resources.FileGeodatabase.ToLower OrElse datasetName.WorkspaceName.Category.ToLower = My.Resources.PersonalGeodatabase.ToLower OrElse datasetName.WorkspaceName.Category.ToLower = My.Resources.SDEConnection.ToLower Then
-                            Select Case dialogDatset.Dataset.Type
+                            Select Case dialogDataset.Dataset.Type
                                 Case esriDatasetType.esriDTFeatureClass
-                                    Dim featureClass As IFeatureClass = dialogDatset.Dataset
+                                    Dim featureClass As IFeatureClass = dialogDataset.Dataset
                                     ' The connection is derived from the dataset name, so the
                                     ' entry points at the workspace the dialog actually opened.
                                     Dim connection = DataSourceWorkspace.GetConnection(datasetName)
-                                    datasource = New SpatialDatabase.Esri.EsriFeatureClass(dialogDatset.DatasetNameString, connection, Types.EsriFeatureType.GetValue(featureClass.FeatureType), Types.EsriGeometryType.GetValue(featureClass.ShapeType))
+                                    datasource = New SpatialDatabase.Esri.EsriFeatureClass(dialogDataset.DatasetNameString, connection, Types.EsriFeatureType.GetValue(featureClass.FeatureType), Types.EsriGeometryType.GetValue(featureClass.ShapeType))
                                 Case esriDatasetType.esriDTFeatureDataset
                                     Dim connection = DataSourceWorkspace.GetConnection(datasetName)
-                                    datasource = New SpatialDatabase.Esri.EsriFeatureDataset(dialogDatset.DatasetNameString, connection)
+                                    datasource = New SpatialDatabase.Esri.EsriFeatureDataset(dialogDataset.DatasetNameString, connection)
                                 Case esriDatasetType.esriDTRasterDataset
-                                    Dim rasterDataset As IRasterDataset = dialogDatset.Dataset
+                                    Dim rasterDataset As IRasterDataset = dialogDataset.Dataset
                                     Dim connection = DataSourceWorkspace.GetConnection(datasetName)
-                                    datasource = New SpatialDatabase.Esri.EsriRasterDataset(dialogDatset.DatasetNameString, connection, rasterDataset.CompressionType, rasterDataset.Format)
+                                    datasource = New SpatialDatabase.Esri.EsriRasterDataset(dialogDataset.DatasetNameString, connection, rasterDataset.CompressionType, rasterDataset.Format)
                                 Case esriDatasetType.esriDTRasterCatalog
 
                                     Dim connection = DataSourceWorkspace.GetConnection(datasetName)
-                                    datasource = New SpatialDatabase.Esri.EsriRasterCatalog(dialogDatset.DatasetNameString, connection)
+                                    datasource = New SpatialDatabase.Esri.EsriRasterCatalog(dialogDataset.DatasetNameString, connection)
                             End Select
                         End If
                 End Select

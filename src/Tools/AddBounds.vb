@@ -9,7 +9,7 @@ Namespace Tools
     ''' Draws one red envelope around the combined extent of every geodataset layer, replacing the
     ''' previous bounds graphic.
     ''' </summary>
-    Friend Class Addbounds
+    Friend Class AddBounds
         Inherits ArcEngine
 
         Private UnionEnvelope As IEnvelope

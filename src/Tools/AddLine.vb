@@ -7,7 +7,7 @@ Namespace Tools
     Friend Class AddLine
         Inherits AddSpatialReferences
 
-#Region "Contructor"
+#Region "Constructor"
 
         Public Sub New()
             MyBase.New()

@@ -91,7 +91,7 @@ Friend NotInheritable Class IdentifyTool
     ''' <param name="y"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Function CreateHitEneveope(ByVal x As Integer, ByVal y As Integer) As IEnvelope
+    Private Function CreateHitEnvelope(ByVal x As Integer, ByVal y As Integer) As IEnvelope
         Dim point As ESRI.ArcGIS.Geometry.IPoint
         Dim hitEnvelope As IEnvelope
         Dim activeview As IActiveView

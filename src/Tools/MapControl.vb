@@ -56,9 +56,9 @@ Partial Public Class MapControl : Inherits Map.MapControl
       Dim spatialReference As ESRI.ArcGIS.Geometry.ISpatialReference = CurrentMap.SpatialReference
       If spatialReference IsNot Nothing Then
         If TypeOf spatialReference Is ESRI.ArcGIS.Geometry.IGeographicCoordinateSystem Then
-          Dim projectedCoordinateSystem As ESRI.ArcGIS.Geometry.IGeographicCoordinateSystem = TryCast(spatialReference, ESRI.ArcGIS.Geometry.IGeographicCoordinateSystem)
+          Dim geographicCoordinateSystem As ESRI.ArcGIS.Geometry.IGeographicCoordinateSystem = TryCast(spatialReference, ESRI.ArcGIS.Geometry.IGeographicCoordinateSystem)
 
-          projection = projectedCoordinateSystem.Name
+          projection = geographicCoordinateSystem.Name
         End If
         ' This test runs after the geographic one, so a reference that matches both reports the
         ' projected name. Any other kind, or no reference at all, gives an empty string.
@@ -226,7 +226,7 @@ Partial Public Class MapControl : Inherits Map.MapControl
   End Sub
 
   Public Overrides Sub ActivateDrawDatasetBounds()
-    Me.Command = New Addbounds
+    Me.Command = New AddBounds
     Me.Command.OnCreate(Me.ArcMapControl)
     ' This is a one-shot command run by OnClick. The current tool is left unchanged.
     Me.Command.OnClick()

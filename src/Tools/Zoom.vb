@@ -41,7 +41,7 @@ Namespace Tools
 
         Protected CurrentHtBitmap As IntPtr
 
-        Protected AssmemblyName As String
+        Protected AssemblyName As String
 
         ''' <summary>
         ''' The map control the tool works on, taken from the hook in OnCreate.

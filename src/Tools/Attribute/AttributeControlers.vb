@@ -18,7 +18,7 @@ Public Class AttributeControlers
     'Compass
     Private Const FieldsTableIndex As Integer = 0
     Private Const SiteInformationIndex As Integer = 1
-    Private Const ProtectsAreasOverlayIndex As Integer = 2
+    Private Const ProtectedAreasOverlayIndex As Integer = 2
 
     Private arrMap As ArrayList
     Private empArr() As String

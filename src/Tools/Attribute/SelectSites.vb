@@ -283,8 +283,8 @@ Namespace Tools.Attribute
         ''' <remarks></remarks>
         Private Shared Function IsLine(ByVal shape As IGeometry) As Boolean
             If shape Is Nothing Then Throw New ArgumentNullException("shape")
-            Dim point As IPolyline = TryCast(shape, IPolyline)
-            If Not point Is Nothing Then Return True
+            Dim polyline As IPolyline = TryCast(shape, IPolyline)
+            If Not polyline Is Nothing Then Return True
             Return False
         End Function
 
@@ -296,8 +296,8 @@ Namespace Tools.Attribute
         ''' <remarks></remarks>
         Private Shared Function IsRegion(ByVal shape As IGeometry) As Boolean
             If shape Is Nothing Then Throw New ArgumentNullException("shape")
-            Dim point As IPolygon = TryCast(shape, IPolygon)
-            If Not point Is Nothing OrElse TypeOf shape Is IEnvelope Then Return True
+            Dim polygon As IPolygon = TryCast(shape, IPolygon)
+            If Not polygon Is Nothing OrElse TypeOf shape Is IEnvelope Then Return True
             Return False
         End Function
 
