@@ -29,7 +29,6 @@ Public Class AxControlMapMethods
     Public Shared Function MapExtentToGeometries(ByVal envelope As IEnvelope, Optional ByVal inWGS84 As Boolean = True) As GeometryCollection
         ' - Create an AO Polygon 
         ' - Translate AO res Geom 2 Geometry 
-        Dim Reference As New Reference()
         ' Uses the default transformation for the envelope's own spatial reference.
         Dim ESRITransformations As New ESRITransformations(envelope.SpatialReference)
 

@@ -40,7 +40,6 @@ Public Class LayerManagementControler
     Private Sub LoadTreeView(ByVal mapcontrol As ESRI.ArcGIS.Controls.IMapControl2)
         ' If the control has no map, the tree stays empty.
         Me.map = mapcontrol.Map
-        Dim layer As ILayer = Nothing
         If Not Me.map Is Nothing Then
             Dim index As Integer
             For index = 0 To Me.map.LayerCount - 1

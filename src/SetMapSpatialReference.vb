@@ -56,8 +56,7 @@ Public Class SetMapSpatialReference
                 End If
             Next
         ElseIf TypeOf layer Is IRasterLayer Then
-            Dim rasterLayer As IRasterLayer = CType(layer, IRasterLayer)
-            geodataset = DirectCast(rasterLayer, IGeoDataset)
+            geodataset = DirectCast(layer, IGeoDataset)
             Me.ArcMapMapControl.SpatialReference = geodataset.SpatialReference
         End If
 

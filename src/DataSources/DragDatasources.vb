@@ -24,7 +24,6 @@ Namespace DataSources
             Dim name As IName = Nothing
             Dim names As IEnumNameEdit
             Dim addedDataSource As Boolean
-            Dim nameArray(0) As String
             Dim fileName As String = String.Empty
             Dim dir As DirectoryInfo
             Dim enumNames As IEnumName
@@ -92,7 +91,7 @@ Namespace DataSources
                                     ' The dataset's DataType string is mapped to the ArcObjects
                                     ' dataset type needed to build its name.
                                     Dim dt As esriDatasetType = ConversionDataTypes.DataSourceToGeodatabaseDataset(dataType)
-                                    Dim connection As EsriGeodatabaseConnection = CType(dataSource, IEsriGeodatabase).GeodatabaseConnection
+                                    Dim connection As EsriGeodatabaseConnection = gdb.GeodatabaseConnection
 
                                     ' Only file, personal and SDE connections are handled when
                                     ' resolving the workspace name.

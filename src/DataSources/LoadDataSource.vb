@@ -96,14 +96,14 @@ Namespace DataSources
                         Select Case gdb.GeodatabaseConnection.GeodatabaseType
                             Case EsriGeodatabaseConnection.ConnectionSource.Personal, EsriGeodatabaseConnection.ConnectionSource.File
                                 gdbConnection = New EsriGeodatabaseConnection
-                                CType(gdbConnection, EsriGeodatabaseConnection).DatabaseName = CType(gdb.GeodatabaseConnection, EsriGeodatabaseConnection).DatabaseName
+                                CType(gdbConnection, EsriGeodatabaseConnection).DatabaseName = gdb.GeodatabaseConnection.DatabaseName
 
                                 loadGeodatabase.LoadFileGeodatabaseDataset(CType(gdbConnection, EsriGeodatabaseConnection), datasource.Name, dataType)
 
                             Case EsriGeodatabaseConnection.ConnectionSource.SDE
                                 ' SDE needs the full connection: server, instance, database, user,
                                 ' password and version.
-                                gdbConnection = New EsriGeodatabaseConnection(CType(gdb.GeodatabaseConnection, EsriGeodatabaseConnection).ServerName, CType(gdb.GeodatabaseConnection, EsriGeodatabaseConnection).InstanceName, CType(gdb.GeodatabaseConnection, EsriGeodatabaseConnection).DatabaseName, CType(gdb.GeodatabaseConnection, EsriGeodatabaseConnection).UserName, CType(gdb.GeodatabaseConnection, EsriGeodatabaseConnection).Password, gdb.GeodatabaseConnection.Version)
+                                gdbConnection = New EsriGeodatabaseConnection(gdb.GeodatabaseConnection.ServerName, gdb.GeodatabaseConnection.InstanceName, gdb.GeodatabaseConnection.DatabaseName, gdb.GeodatabaseConnection.UserName, gdb.GeodatabaseConnection.Password, gdb.GeodatabaseConnection.Version)
                                 loadGeodatabase.LoadSDEDataset(CType(gdbConnection, EsriGeodatabaseConnection), datasource.Name, dataType)
                         End Select
                 End Select

@@ -22,7 +22,6 @@ Public Class Offline
                                               ByVal destinationDirectory As DirectoryInfo,
                                               ByVal spatialSearch As Galrono.Compass.BusinessLayer.Spatial.ISearch) As Object
 
-        Dim dataSource As Galrono.Compass.BusinessLayer.DataSources.IDataSource = dataSourceObject
         Dim outData As New Galrono.Compass.BusinessLayer.DataSources.Operations.OfflineDataSource()
         ' This conversion runs before the Try, so an object that is not an IDataSource raises an
         ' exception to the caller instead of producing an error result.
@@ -143,7 +142,7 @@ Public Class Offline
                     ' A connection source other than Path, Mdb or Sde leaves currentGeodatabase as
                     ' Nothing. The copy call or the TargetPath read then fails, and the Catch
                     ' reports that failure.
-                    Select Case CType(esriGeodatabaseConnection.GeodatabaseType, Galrono.Compass.BusinessLayer.Common.Connection.EsriGeodatabaseConnection.ConnectionSource)
+                    Select Case esriGeodatabaseConnection.GeodatabaseType
                         Case Galrono.Compass.BusinessLayer.Common.Connection.EsriGeodatabaseConnection.ConnectionSource.Path
                             currentGeodatabase = New Galrono.Compass.Map.Arccommon.Offline.FileGeodatabase(New DirectoryInfo(esriGeodatabaseConnection.DatabaseName), newDataSource.Name, destinationDirectory)
                         Case Galrono.Compass.BusinessLayer.Common.Connection.EsriGeodatabaseConnection.ConnectionSource.Mdb

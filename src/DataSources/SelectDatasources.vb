@@ -24,7 +24,6 @@ Public Class SelectDatasources
     ''' </summary>
     Public Shared Function SelectAllDataSources(ByVal directory As DirectoryInfo, Optional ByVal getAllDatasets As Boolean = True) As DataSourceCollection
         Dim datasources As New DataSourceCollection
-        Dim datasource As DataSource = Nothing
         Dim _factory As New ArcObjectsFactory
         Dim directoryHelper As New ArcCommon.Layers.Directory
         Dim _eds As IEnumDatasetName = Nothing
@@ -206,7 +205,6 @@ Public Class SelectDatasources
         Dim directoryHelper As New ArcCommon.Layers.Directory
         Dim _eds As IEnumDatasetName = Nothing
         Dim dsn As IDatasetName
-        Dim dataset As EsriFile
         Dim ds As DataSource
         ' An exception anywhere in the CAD scan ends it. Entries added before the failure stay in
         ' the collection, and the caller still goes on to the SDC scan.
@@ -357,8 +355,6 @@ Public Class SelectDatasources
                     Case esriDatasetType.esriDTFeatureDataset
                         datasource = New SpatialDatabase.Esri.EsriFeatureDataset(dsn.Name, New Connection.EsriGeodatabaseConnection(filePath))
                     Case esriDatasetType.esriDTRasterDataset
-
-                        Dim raster As IRasterDatasetName = dsn
                         datasource = New SpatialDatabase.Esri.EsriRasterDataset(dsn.Name, New Connection.EsriGeodatabaseConnection(filePath))
                     Case esriDatasetType.esriDTRasterCatalog
                         datasource = New SpatialDatabase.Esri.EsriRasterCatalog(dsn.Name, New Connection.EsriGeodatabaseConnection(filePath))
@@ -385,7 +381,6 @@ Public Class SelectDatasources
         Dim datasets As Map.ArcMap.Dialogs.LayerDialog.DialogDatasets = dialog.Datasets
         If Not datasets Is Nothing Then
             For Each dialogDataset As Map.ArcMap.Dialogs.LayerDialog.DialogDataset In dialog.Datasets
-                Dim cat As Boolean = False
                 datasource = Nothing
                 Select Case dialogDataset.DataType
                     Case My.Resources.SDCFeatureDataset.ToLower

@@ -59,7 +59,6 @@ Namespace Tools
                     Next
                 ElseIf TypeOf layer Is IGeoDataset Then
                     geodataset = DirectCast(layer, IGeoDataset)
-                    Dim sr As ISpatialReference = geodataset.SpatialReference
                     Me.UnionEnvelope.Union(geodataset.Extent)
                 End If
                 Return

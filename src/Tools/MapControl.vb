@@ -159,9 +159,7 @@ Partial Public Class MapControl : Inherits Map.MapControl
   End Sub
 
   Public Overrides Sub ActivateZoomInTool()
-    Dim arcMap As Boolean = UseNativeInterface
-
-    Select Case arcMap
+    Select Case UseNativeInterface
       Case False
         Me.Command = New ZoomInCadCorp
       Case True
@@ -173,9 +171,7 @@ Partial Public Class MapControl : Inherits Map.MapControl
   End Sub
 
   Public Overrides Sub ActivateZoomOutTool()
-    Dim arcMap As Boolean = UseNativeInterface
-
-    Select Case arcMap
+    Select Case UseNativeInterface
       Case False
         Me.Command = New ZoomOutCadCorp
       Case True
@@ -498,7 +494,6 @@ Partial Public Class MapControl : Inherits Map.MapControl
   End Function
 
   Public Overrides Function SetSpatialReference(ByVal spatialReference As BusinessLayer.Spatial.IReference, Optional ByVal FromWGS84 As Boolean = True) As Boolean
-    Dim refresh As BusinessLayer.Spatial.IGeometry = Nothing
     GraphicOperations.DeleteGraphics(SpatialRefGraphics, Me.ArcMapControl.ActiveView)
 
     Arccommon.SpatialReference.DisplaySpatialReference.Display(spatialReference, Me.ArcMapControl, SpatialRefGraphics, FromWGS84)

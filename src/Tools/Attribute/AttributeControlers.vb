@@ -141,9 +141,6 @@ Public Class AttributeControlers
         element = enumerator.Next
 
         While Not element Is Nothing
-            Dim layer As ESRI.ArcGIS.Carto.ILayer
-
-            layer = TryCast(element, ESRI.ArcGIS.Carto.ILayer)
             'Next Element
             element = enumerator.Next
         End While

@@ -44,7 +44,6 @@ Namespace Tools.Attribute
             Dim esriLayers As AttributeLayers
             Dim querySites As New Collection(Of String())
             Dim queryResults As ICollection(Of QueryResults)
-            Dim supportLayer As ILayer
             Dim supportLayers As SupportTables
 
             Try
@@ -176,12 +175,9 @@ Namespace Tools.Attribute
             Dim lineElement As ESRI.ArcGIS.Carto.ILineElement
             Dim polygonElement As ESRI.ArcGIS.Carto.IPolygonElement
 
-            Dim color As ESRI.ArcGIS.Display.IColor
             Dim simpleLineSymbol As ESRI.ArcGIS.Display.ISimpleLineSymbol
             Dim simpleFillSymbol As ESRI.ArcGIS.Display.ISimpleFillSymbol
-            Dim symbol As ESRI.ArcGIS.Display.ISymbol
 
-            color = Nothing
             element = Nothing
             graphicLayer = Nothing
             graphicContainer = Nothing
